@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The suite's files: each table is an XML file read into a DataTable whose columns are defined by
 ''' the caller, so a hand-written file needs no schema. A missing file reads as an empty table.

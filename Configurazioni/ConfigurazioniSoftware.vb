@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Globalization
-
 ''' <summary>
 ''' The suite's configuration for one data folder: the texts in the user's language, the options,
 ''' the standard images and screen factors, the standard look of the forms and their layout pass.

@@ -1,5 +1,3 @@
-Imports C1.Win.C1TrueDBGrid
-
 ''' <summary>
 ''' The suite's grid: MaxRow rows high at the layout pass, which shows each MyDataGridTextColumn in
 ''' its own Split only, when Visibile, with its Width and Locked. An edit outside a column's limits

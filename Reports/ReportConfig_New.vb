@@ -39,8 +39,15 @@ Public Class ReportConfig_New
         Me.Text = Titolo()
         With Documento
             .DocumentName = Me.Text
-            .DefaultPageSettings.Landscape = True
             .DefaultPageSettings.Margins = New Printing.Margins(40, 40, 40, 40)
+            If TipoDiStampa = valTipoDiStampa.PRINTER Then
+                .DefaultPageSettings.Landscape = True
+            Else
+                ' mono's preview draws every sheet upright: the landscape sheet is given turned.
+                With .DefaultPageSettings.PaperSize
+                    Documento.DefaultPageSettings.PaperSize = New Printing.PaperSize(.PaperName, .Height, .Width)
+                End With
+            End If
         End With
 
         If TipoDiStampa = valTipoDiStampa.PRINTER Then
@@ -169,32 +176,50 @@ Public Class ReportConfig_New
     End Sub
 
     ''' <summary>
-    ''' A page: the title, the column headings, then as many rows as fit. The description columns
-    ''' take 15% of the width each, the total column two day columns, the days the rest.
+    ''' A page is drawn on an image at 200 dpi and the image on the sheet, the same for the
+    ''' preview and the printer (mono's printer graphics misplace text drawn on them directly).
     ''' </summary>
     Private Sub Documento_PrintPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs) Handles Documento.PrintPage
         Dim Area As Rectangle = e.MarginBounds
-        Dim Giorni As Integer = Righe.Columns.Count - 3
-        Dim Larghezze As New List(Of Single)
-        Dim Intestazioni As New List(Of String)
-        Dim Y As Single = Area.Top
+        Using Immagine As New Bitmap(Area.Width * 2, Area.Height * 2)
+            Immagine.SetResolution(200, 200)
+            Using G As Graphics = Graphics.FromImage(Immagine)
+                G.Clear(Color.White)
+                G.ScaleTransform(2, 2)
+                DisegnaPagina(G, Area.Width, Area.Height)
+            End Using
+            e.Graphics.DrawImage(Immagine, Area)
+        End Using
+        e.HasMorePages = RigaCorrente < Righe.Rows.Count
+    End Sub
 
-        Using Carattere As New Font("Arial", 7), CarattereTitolo As New Font("Arial", 12, FontStyle.Bold), Formato As New StringFormat
-            Dim Altezza As Single = Carattere.GetHeight(e.Graphics) * 1.4F
-            Dim LarghezzaGiorno As Single = Area.Width * 0.7F / (Giorni + 2)
+    ''' <summary>
+    ''' The title, the column headings, then as many rows as fit, in hundredths of an inch. The
+    ''' description columns take 12% of the width each, the total column two day columns, the
+    ''' days the rest.
+    ''' </summary>
+    Private Sub DisegnaPagina(ByVal G As Graphics, ByVal Larghezza As Single, ByVal Altezza As Single)
+        Dim Giorni As Integer = Righe.Columns.Count - 3
+        Dim LarghezzaGiorno As Single = Larghezza * 0.76F / (Giorni + 2)
+        Dim Larghezze As New List(Of Single)({Larghezza * 0.12F, Larghezza * 0.12F})
+        Dim Intestazioni As New List(Of String)
+        Dim Y As Single = 0
+
+        ' Sizes in World units (hundredths of an inch) so that the scale of the image applies.
+        Using Carattere As New Font("Arial", 6.5F * 100 / 72.0F, GraphicsUnit.World), CarattereTitolo As New Font("Arial", 12 * 100 / 72.0F, FontStyle.Bold, GraphicsUnit.World), Formato As New StringFormat
+            Dim AltezzaRiga As Single = Carattere.Size * 1.6F
             Formato.LineAlignment = StringAlignment.Center
             Formato.Trimming = StringTrimming.EllipsisCharacter
             Formato.FormatFlags = StringFormatFlags.NoWrap
 
-            e.Graphics.DrawString(Titolo(), CarattereTitolo, Brushes.Black, Area.Left, Y)
-            Y += CarattereTitolo.GetHeight(e.Graphics) * 1.5F
+            G.DrawString(Titolo(), CarattereTitolo, Brushes.Black, 0, Y)
+            Y += CarattereTitolo.Size * 2
 
             If ReportName = "ORARIO MENSILE COMMESSA" Then
                 Intestazioni.AddRange({ConfigurazioniSoftware.DescrizioniInLingua(322), ConfigurazioniSoftware.DescrizioniInLingua(717)})
             Else
                 Intestazioni.AddRange({ConfigurazioniSoftware.DescrizioniInLingua(717), ConfigurazioniSoftware.DescrizioniInLingua(906).TrimEnd(":"c)})
             End If
-            Larghezze.AddRange({Area.Width * 0.15F, Area.Width * 0.15F})
             For Giorno As Integer = 1 To Giorni
                 Intestazioni.Add(Giorno.ToString)
                 Larghezze.Add(LarghezzaGiorno)
@@ -202,22 +227,22 @@ Public Class ReportConfig_New
             Intestazioni.Add(ConfigurazioniSoftware.DescrizioniInLingua(303))
             Larghezze.Add(LarghezzaGiorno * 2)
 
-            DisegnaRiga(e.Graphics, Intestazioni, Larghezze, Area.Left, Y, Altezza, Carattere, Formato)
-            Y += Altezza
-            Do While RigaCorrente < Righe.Rows.Count AndAlso Y + Altezza <= Area.Bottom
+            DisegnaRiga(G, Intestazioni, Larghezze, Y, AltezzaRiga, Carattere, Formato)
+            Y += AltezzaRiga
+            Do While RigaCorrente < Righe.Rows.Count AndAlso Y + AltezzaRiga <= Altezza
                 Dim Celle As New List(Of String)
                 For Each Cella As Object In Righe.Rows(RigaCorrente).ItemArray
                     Celle.Add(Cella.ToString)
                 Next
-                DisegnaRiga(e.Graphics, Celle, Larghezze, Area.Left, Y, Altezza, Carattere, Formato)
-                Y += Altezza
+                DisegnaRiga(G, Celle, Larghezze, Y, AltezzaRiga, Carattere, Formato)
+                Y += AltezzaRiga
                 RigaCorrente += 1
             Loop
         End Using
-        e.HasMorePages = RigaCorrente < Righe.Rows.Count
     End Sub
 
-    Private Shared Sub DisegnaRiga(ByVal G As Graphics, ByVal Celle As List(Of String), ByVal Larghezze As List(Of Single), ByVal X As Single, ByVal Y As Single, ByVal Altezza As Single, ByVal Carattere As Font, ByVal Formato As StringFormat)
+    Private Shared Sub DisegnaRiga(ByVal G As Graphics, ByVal Celle As List(Of String), ByVal Larghezze As List(Of Single), ByVal Y As Single, ByVal Altezza As Single, ByVal Carattere As Font, ByVal Formato As StringFormat)
+        Dim X As Single = 0
         For A As Integer = 0 To Celle.Count - 1
             Dim Cella As New RectangleF(X, Y, Larghezze(A), Altezza)
             Formato.Alignment = If(A < 2, StringAlignment.Near, StringAlignment.Center)

@@ -127,11 +127,6 @@ Namespace C1.Win.C1TrueDBGrid
             MyBase.InsertItem(index, item)
             item.Grid = _grid : _grid.MarkDirty()
         End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As C1DataColumn)
-            _grid.Forget(Me(index))
-            MyBase.SetItem(index, item)
-            item.Grid = _grid : _grid.MarkDirty()
-        End Sub
         Protected Overrides Sub RemoveItem(index As Integer)
             _grid.Forget(Me(index))
             MyBase.RemoveItem(index)
@@ -301,11 +296,12 @@ Namespace C1.Win.C1TrueDBGrid
     End Namespace
 
     Namespace BaseGrid
-        ''' <summary>The grid's base control, with its own BindingContext.</summary>
+        ''' <summary>The grid's base control, with its own BindingContext and a single border.</summary>
         Public MustInherit Class Frame
             Inherits UserControl
             Protected Sub New()
                 BindingContext = New BindingContext()
+                BorderStyle = BorderStyle.FixedSingle
             End Sub
             ''' <summary>Binds a DataTable or a DataView (dataMember ""); the columns stay.</summary>
             Public MustOverride Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
@@ -354,10 +350,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         Public Overrides Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
-            Try
-                Manager?.EndCurrentEdit()
-            Catch ex As Exception
-            End Try
+            Manager?.EndCurrentEdit()
             If _table IsNot Nothing Then RemoveHandler _table.ColumnChanging, AddressOf TableColumnChanging
             _source = dataSource : _member = If(dataMember, "")
             _table = If(TryCast(dataSource, DataTable), TryCast(dataSource, DataView)?.Table)
@@ -485,7 +478,7 @@ Namespace C1.Win.C1TrueDBGrid
 
         Private Sub PostedBuild()
             _posted = False
-            EnsureBuilt()
+            If Not IsDisposed Then EnsureBuilt()
         End Sub
 
         Private Sub EnsureBuilt()
@@ -515,12 +508,12 @@ Namespace C1.Win.C1TrueDBGrid
                     Dim g As New DataGridView With {.Tag = s, .AutoGenerateColumns = False, .RowHeadersVisible = False,
                         .AllowUserToAddRows = _addNew, .AllowUserToDeleteRows = False, .AllowUserToOrderColumns = _colMove,
                         .AllowUserToResizeRows = False, .AllowUserToResizeColumns = False, .MultiSelect = False,
-                        .BorderStyle = BorderStyle.FixedSingle, .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing,
+                        .BorderStyle = BorderStyle.None, .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing,
                         .SelectionMode = If(highlight, DataGridViewSelectionMode.FullRowSelect, DataGridViewSelectionMode.CellSelect)}
                     g.ColumnHeadersHeight = RowHeight
                     g.RowTemplate.Height = RowHeight
                     If Not highlight Then
-                        ' A dotted-border marquee: the current cell keeps its colours.
+                        ' The dotted-border marquee: the current cell keeps its colours.
                         g.DefaultCellStyle.SelectionBackColor = SystemColors.Window
                         g.DefaultCellStyle.SelectionForeColor = SystemColors.WindowText
                     End If
@@ -535,8 +528,8 @@ Namespace C1.Win.C1TrueDBGrid
                     AddHandler g.CellFormatting, AddressOf ViewCellFormatting
                     AddHandler g.CellValueChanged, AddressOf ViewCellValueChanged
                     AddHandler g.DataError, AddressOf ViewDataError
-                    AddHandler g.Scroll, AddressOf ViewScroll
-                    AddHandler g.Paint, AddressOf ViewPaint
+                    AddHandler g.Scroll, AddressOf ViewMoved
+                    AddHandler g.Paint, AddressOf ViewMoved
                     Controls.Add(g)
                     If Manager IsNot Nothing Then
                         g.DataSource = _source
@@ -560,8 +553,8 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
 
         ''' <summary>
-        ''' Side by side under the caption band: each split as wide as its columns plus its border,
-        ''' the last one the rest of the control, and the only one with a vertical scroll bar.
+        ''' Side by side under the caption band: each split exactly as wide as its columns, the last
+        ''' one the rest of the control, and the only one with a vertical scroll bar.
         ''' </summary>
         Private Sub LayoutSplits()
             Dim shown As List(Of Split) = _splitList.Where(Function(s) s.View IsNot Nothing).ToList()
@@ -569,12 +562,12 @@ Namespace C1.Win.C1TrueDBGrid
             Dim x As Integer = 0
             For i As Integer = 0 To shown.Count - 1
                 Dim s As Split = shown(i), last As Boolean = i = shown.Count - 1
-                Dim w As Integer = s.View.Columns.Cast(Of DataGridViewColumn).Sum(Function(c) c.Width) + 2
+                Dim w As Integer = s.View.Columns.Cast(Of DataGridViewColumn).Sum(Function(c) c.Width)
                 If last Then w = Math.Max(1, ClientSize.Width - x)
                 s.View.ScrollBars = If(Not last, ScrollBars.None,
                     If(s.VScrollBar.Style = ScrollBarStyleEnum.None, ScrollBars.None, ScrollBars.Vertical) Or
                     If(s.HScrollBar.Style = ScrollBarStyleEnum.None, ScrollBars.None, ScrollBars.Horizontal))
-                s.Head?.SetBounds(x, 0, w, band)
+                s.Head?.SetBounds(Math.Max(0, x - 1), 0, w + Math.Min(1, x), band)
                 s.View.SetBounds(x, band, w, Math.Max(1, ClientSize.Height - band))
                 x += w
             Next
@@ -654,22 +647,35 @@ Namespace C1.Win.C1TrueDBGrid
             If g.IsCurrentCellInEditMode Then g.CancelEdit()
         End Sub
 
-        Private Sub ViewScroll(sender As Object, e As ScrollEventArgs)
-            If e.ScrollOrientation = ScrollOrientation.VerticalScroll Then SyncRows(CType(sender, DataGridView))
+        ''' <summary>
+        ''' A split that scrolled, or whose FirstDisplayedScrollingRowIndex was set, brings the others
+        ''' to the same first row. Mono's DataGridView keeps that property as a plain field, scrolls
+        ''' only on its vertical bar's Scroll event and tells its position by VerticalScrollingOffset,
+        ''' so under mono the bar's event is raised as well.
+        ''' </summary>
+        Private Sub ViewMoved(sender As Object, e As EventArgs)
+            Dim g As DataGridView = CType(sender, DataGridView), top As Integer = g.FirstDisplayedScrollingRowIndex
+            If BarScroll IsNot Nothing AndAlso (top = _top OrElse top < 0) Then top = g.VerticalScrollingOffset \ Math.Max(1, g.RowTemplate.Height)
+            If Not _syncing AndAlso Not _building AndAlso top >= 0 AndAlso top <> _top Then ScrollAll(top)
         End Sub
 
-        Private Sub ViewPaint(sender As Object, e As PaintEventArgs)
-            SyncRows(CType(sender, DataGridView))
-        End Sub
+        Private Shared ReadOnly BarScroll As Reflection.MethodInfo = If(Type.GetType("Mono.Runtime") Is Nothing, Nothing,
+            GetType(ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance))
 
-        ''' <summary>A split whose first shown row moved (it scrolled) scrolls the others to it.</summary>
-        Private Sub SyncRows(view As DataGridView)
-            Dim top As Integer = view.FirstDisplayedScrollingRowIndex
-            If _syncing OrElse _building OrElse top < 0 OrElse top = _top Then Return
+        ''' <summary>Shows row top first in every split.</summary>
+        Private Sub ScrollAll(top As Integer)
             _top = top : _syncing = True
             Try
                 For Each s As Split In _splitList
-                    If s.View IsNot Nothing AndAlso s.View IsNot view AndAlso top < s.View.RowCount AndAlso s.View.FirstDisplayedScrollingRowIndex <> top Then s.View.FirstDisplayedScrollingRowIndex = top
+                    Dim g As DataGridView = s.View
+                    If g Is Nothing OrElse g.RowCount = 0 Then Continue For
+                    Dim row As Integer = Math.Max(0, Math.Min(top, g.RowCount - 1))
+                    g.FirstDisplayedScrollingRowIndex = row
+                    Dim bar As VScrollBar = g.Controls.OfType(Of VScrollBar)().FirstOrDefault()
+                    If BarScroll Is Nothing OrElse bar Is Nothing Then Continue For
+                    Dim offset As Integer = row * g.RowTemplate.Height
+                    bar.Value = Math.Max(bar.Minimum, Math.Min(offset, bar.Maximum))
+                    BarScroll.Invoke(bar, {New ScrollEventArgs(ScrollEventType.ThumbPosition, offset, ScrollOrientation.VerticalScroll)})
                 Next
             Finally
                 _syncing = False

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Globalization
-Imports GestioneOrari
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -69,7 +65,7 @@ Public Class LavoriTests
                 Assert.Equal("6 30", Valori(Bianchi, "@OreTotale", "@MinutiTotale"))
                 Campo(Of MyButton)(Foglio, "btnOK").PerformClick()
             End Sub)
-        Assert.Equal("Verdi Luca=8, Rossi Mario=8.25, Bianchi Anna=6.5", Giorno(Finestra, 7))
+        Assert.Equal("Bianchi Anna=6.5, Verdi Luca=8, Rossi Mario=8.25", Giorno(Finestra, 7))
         Finestra.Close()
     End Sub
 
@@ -118,7 +114,7 @@ Public Class LavoriTests
                 Campo(Of MyButton)(Foglio, "btnOK").PerformClick()
             End Sub)
         Assert.Contains("'Rossi Mario'", Avviso)
-        Assert.Contains("Straordinario (01/11/2026-30/11/2026): 1 ore 30 / 1 ore", Avviso)
+        Assert.Contains("Straordinario (" & #11/1/2026#.ToShortDateString & "-" & #11/30/2026#.ToShortDateString & "): 1 ore 30 / 1 ore", Avviso)
         Dim Ore As New Ore With {.ConfigurazioniSoftware = New ConfigurazioniSoftware(Cartella)}
         Dim Salvata As OraClass = Ore.Load(#11/2/2026#, #11/2/2026#, True, 0, 0).Find(Function(O) O.Dipendente = 1 AndAlso O.CodiceOrario = 2)
         Assert.Equal({1, 30}, {Salvata.Ore, Salvata.Minuti})
@@ -175,7 +171,8 @@ Public Class LavoriTests
     Public Sub Stampa_PerDipendenteEPerCommessa_AVideoEInStampante()
         Dim Finestra As GestioneMensile = Visualizza(DatiDiProva())
         Dim CartellaPdf As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-        Dim Prima As Integer = If(Directory.Exists(CartellaPdf), Directory.GetFiles(CartellaPdf, "*.pdf").Length, 0)
+        Dim Inizio As Date = Now.AddSeconds(-1)
+        Dim Stampati As Func(Of Integer) = Function() If(Directory.Exists(CartellaPdf), Array.FindAll(Directory.GetFiles(CartellaPdf, "*.pdf"), Function(F) File.GetLastWriteTime(F) >= Inizio).Length, 0)
         Dim Anteprime As New List(Of Integer)
         For Each Uscita As String In {"tlbBtnVideo", "tlbBtnStampa"}
             Quando("Stampa",
@@ -199,10 +196,10 @@ Public Class LavoriTests
         Next
         Assert.Equal({1, 1}, Anteprime)
         Dim Attesa As Date = Now.AddSeconds(60)
-        While (Not Directory.Exists(CartellaPdf) OrElse Directory.GetFiles(CartellaPdf, "*.pdf").Length < Prima + 2) AndAlso Now < Attesa
+        While Stampati() < 2 AndAlso Now < Attesa
             Threading.Thread.Sleep(500)
         End While
-        Assert.Equal(Prima + 2, Directory.GetFiles(CartellaPdf, "*.pdf").Length)
+        Assert.Equal(2, Stampati())
         Finestra.Close()
     End Sub
 

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>
 ''' Test helpers: a data folder written by hand, private members reached by reflection, and actions
 ''' run on a window once it shows (the forms open modal or wait in a loop of their own).
