@@ -113,7 +113,7 @@ End Class
 ''' </summary>
 Public Class MyToolBar
     Inherits ToolBar
-    Public ReadOnly Property ToolTip As New Label With {.AutoSize = False, .Width = 250, .TextAlign = ContentAlignment.MiddleRight}
+    Public ReadOnly Property ToolTip As New Label With {.AutoSize = False, .Width = 250, .TextAlign = ContentAlignment.MiddleCenter}
 
     Public Sub New()
         Appearance = ToolBarAppearance.Flat

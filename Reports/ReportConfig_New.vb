@@ -31,23 +31,21 @@ Public Class ReportConfig_New
     ''' The first row not yet printed, reset at each start of printing.
     ''' </summary>
     Private RigaCorrente As Integer
-    Private WithEvents Documento As New Printing.PrintDocument
+    Private WithEvents Documento As Printing.PrintDocument
     Private ReadOnly Anteprima As New PrintPreviewControl
 
     Private Sub ReportConfig_New_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Righe = CalcolaRighe()
         Me.Text = Titolo()
+        Documento = New Printing.PrintDocument
         With Documento
             .DocumentName = Me.Text
             .DefaultPageSettings.Margins = New Printing.Margins(40, 40, 40, 40)
-            If TipoDiStampa = valTipoDiStampa.PRINTER Then
-                .DefaultPageSettings.Landscape = True
-            Else
-                ' mono's preview draws every sheet upright: the landscape sheet is given turned.
-                With .DefaultPageSettings.PaperSize
-                    Documento.DefaultPageSettings.PaperSize = New Printing.PaperSize(.PaperName, .Height, .Width)
-                End With
-            End If
+            ' Landscape as a sheet given turned, not with Landscape: under mono the preview ignores
+            ' Landscape and the print filters turn every page after the first.
+            With .DefaultPageSettings.PaperSize
+                Documento.DefaultPageSettings.PaperSize = New Printing.PaperSize(.PaperName, .Height, .Width)
+            End With
         End With
 
         If TipoDiStampa = valTipoDiStampa.PRINTER Then
@@ -147,20 +145,18 @@ Public Class ReportConfig_New
         Dim Riga As DataRow = Tabella.NewRow
         Dim Giorni(31) As Double
         Dim Minuti(31) As Integer
-        Dim Presente(31) As Boolean
 
         For Each Voce As Configurazioni.OraClass In Voci
             Giorni(Voce.Giorno) += Voce.Giorni
             Minuti(Voce.Giorno) += Voce.Ore * 60 + Voce.Minuti
-            Presente(Voce.Giorno) = True
             Giorni(0) += Voce.Giorni
             Minuti(0) += Voce.Ore * 60 + Voce.Minuti
         Next
 
         Riga("Descrizione1") = Descrizione1
         Riga("Descrizione2") = Descrizione2
-        For Giorno As Integer = 1 To Tabella.Columns.Count - 3
-            If Presente(Giorno) Then Riga(Giorno.ToString) = Valore(InGiorni, Giorni(Giorno), Minuti(Giorno))
+        For Each Voce As Configurazioni.OraClass In Voci
+            Riga(Voce.Giorno.ToString) = Valore(InGiorni, Giorni(Voce.Giorno), Minuti(Voce.Giorno))
         Next
         Riga("Totale") = Valore(InGiorni, Giorni(0), Minuti(0))
         Tabella.Rows.Add(Riga)
@@ -209,7 +205,6 @@ Public Class ReportConfig_New
         Using Carattere As New Font("Arial", 6.5F * 100 / 72.0F, GraphicsUnit.World), CarattereTitolo As New Font("Arial", 12 * 100 / 72.0F, FontStyle.Bold, GraphicsUnit.World), Formato As New StringFormat
             Dim AltezzaRiga As Single = Carattere.Size * 1.6F
             Formato.LineAlignment = StringAlignment.Center
-            Formato.Trimming = StringTrimming.EllipsisCharacter
             Formato.FormatFlags = StringFormatFlags.NoWrap
 
             G.DrawString(Titolo(), CarattereTitolo, Brushes.Black, 0, Y)
@@ -230,24 +225,22 @@ Public Class ReportConfig_New
             DisegnaRiga(G, Intestazioni, Larghezze, Y, AltezzaRiga, Carattere, Formato)
             Y += AltezzaRiga
             Do While RigaCorrente < Righe.Rows.Count AndAlso Y + AltezzaRiga <= Altezza
-                Dim Celle As New List(Of String)
-                For Each Cella As Object In Righe.Rows(RigaCorrente).ItemArray
-                    Celle.Add(Cella.ToString)
-                Next
-                DisegnaRiga(G, Celle, Larghezze, Y, AltezzaRiga, Carattere, Formato)
+                DisegnaRiga(G, Array.ConvertAll(Righe.Rows(RigaCorrente).ItemArray, Function(Cella) Cella.ToString), Larghezze, Y, AltezzaRiga, Carattere, Formato)
                 Y += AltezzaRiga
                 RigaCorrente += 1
             Loop
         End Using
     End Sub
 
-    Private Shared Sub DisegnaRiga(ByVal G As Graphics, ByVal Celle As List(Of String), ByVal Larghezze As List(Of Single), ByVal Y As Single, ByVal Altezza As Single, ByVal Carattere As Font, ByVal Formato As StringFormat)
+    Private Shared Sub DisegnaRiga(ByVal G As Graphics, ByVal Celle As IList(Of String), ByVal Larghezze As List(Of Single), ByVal Y As Single, ByVal Altezza As Single, ByVal Carattere As Font, ByVal Formato As StringFormat)
         Dim X As Single = 0
         For A As Integer = 0 To Celle.Count - 1
             Dim Cella As New RectangleF(X, Y, Larghezze(A), Altezza)
             Formato.Alignment = If(A < 2, StringAlignment.Near, StringAlignment.Center)
             G.DrawRectangle(Pens.Black, Cella.X, Cella.Y, Cella.Width, Cella.Height)
-            G.DrawString(Celle(A), Carattere, Brushes.Black, Cella, Formato)
+            G.SetClip(Cella)
+            G.DrawString(Celle(A), Carattere, Brushes.Black, RectangleF.Inflate(Cella, -2, 0), Formato)
+            G.ResetClip()
             X += Larghezze(A)
         Next
     End Sub

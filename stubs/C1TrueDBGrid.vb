@@ -1,9 +1,5 @@
-' Stand-in for the commercial grid library C1.Win.C1TrueDBGrid (ComponentOne True DBGrid), written
-' from what this project calls. It is built on WinForms' DataGridView: one per shown split, side by
-' side, all bound to the same source through the grid's own BindingContext.
-Imports System.Collections.ObjectModel
-Imports System.ComponentModel
-Imports System.Linq
+' Stand-in for the commercial grid library C1.Win.C1TrueDBGrid, written from what this project calls:
+' one WinForms DataGridView per shown split, side by side, all bound through the grid's BindingContext.
 
 Namespace C1.Win.C1TrueDBGrid
 
@@ -30,10 +26,7 @@ Namespace C1.Win.C1TrueDBGrid
         Free
     End Enum
 
-    ''' <summary>
-    ''' Colours, wrapping and alignment of a cell, a display column or a split caption. Changing the
-    ''' wrapping or the alignment of a column or caption style rebuilds the grid.
-    ''' </summary>
+    ''' <summary>Colours of a cell; wrapping of a display column; alignment of a split caption.</summary>
     Public Class Style
         Friend Changed As Action
         Private _wrap As Boolean
@@ -82,10 +75,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Sub
     End Class
 
-    ''' <summary>
-    ''' A field of the bound list. Value reads and writes that field in the current row of the
-    ''' grid's CurrencyManager (DBNull when there is no current row, no DataField or no such field).
-    ''' </summary>
+    ''' <summary>A field of the bound list; Value is its value in the current row (or DBNull).</summary>
     Public Class C1DataColumn
         Friend Grid As C1TrueDBGrid
         Private _field As String = ""
@@ -175,7 +165,6 @@ Namespace C1.Win.C1TrueDBGrid
                 _locked = value : _grid.MarkDirty()
             End Set
         End Property
-        ''' <summary>True raises the grid's FetchCellStyle for each cell of the column.</summary>
         Public Property FetchStyle As Boolean
             Get
                 Return _fetch
@@ -184,7 +173,6 @@ Namespace C1.Win.C1TrueDBGrid
                 _fetch = value : _grid.MarkDirty()
             End Set
         End Property
-        ''' <summary>Free blanks a cell equal to the one above it.</summary>
         Public Property Merge As ColumnMergeEnum
             Get
                 Return _merge
@@ -195,10 +183,7 @@ Namespace C1.Win.C1TrueDBGrid
         End Property
     End Class
 
-    ''' <summary>
-    ''' A vertical band of the grid with its own caption and its own view of the columns. A split
-    ''' with SplitSize 0, or with no visible column of Width above 0, is not shown.
-    ''' </summary>
+    ''' <summary>A band of the grid with its own caption and view of the columns.</summary>
     Public Class Split
         Friend ReadOnly Grid As C1TrueDBGrid
         Friend View As DataGridView
@@ -210,15 +195,12 @@ Namespace C1.Win.C1TrueDBGrid
         Public ReadOnly Property CaptionStyle As New Style
         Public ReadOnly Property VScrollBar As New Util.SBar
         Public ReadOnly Property HScrollBar As New Util.SBar
-        ''' <summary>Kept only: the split is as wide as its columns.</summary>
+        ''' <summary>Kept only: a split is as wide as its columns.</summary>
         Public Property SplitSizeMode As SizeModeEnum
-        ''' <summary>Kept only: the split is as wide as its columns.</summary>
         Public Property MinWidth As Integer
         Friend Sub New(grid As C1TrueDBGrid)
             Me.Grid = grid
             CaptionStyle.Changed = AddressOf grid.MarkDirty
-            VScrollBar.Changed = AddressOf grid.MarkDirty
-            HScrollBar.Changed = AddressOf grid.MarkDirty
         End Sub
         Public Property Caption As String
             Get
@@ -228,7 +210,7 @@ Namespace C1.Win.C1TrueDBGrid
                 _caption = If(value, "") : Grid.MarkDirty()
             End Set
         End Property
-        ''' <summary>Height of the caption band; the grid's RowHeight until set.</summary>
+        ''' <summary>The grid's RowHeight until set.</summary>
         Public Property CaptionHeight As Integer
             Get
                 Return If(_captionHeight >= 0, _captionHeight, Grid.RowHeight)
@@ -271,7 +253,7 @@ Namespace C1.Win.C1TrueDBGrid
         Friend Sub New(list As IList(Of Split))
             MyBase.New(list)
         End Sub
-        ''' <summary>Number of side-by-side splits, that is every split.</summary>
+        ''' <summary>Splits side by side: all of them.</summary>
         Public ReadOnly Property ColCount As Integer
             Get
                 Return Count
@@ -280,18 +262,9 @@ Namespace C1.Win.C1TrueDBGrid
     End Class
 
     Namespace Util
+        ''' <summary>A split's scroll bar: None hides it at the next rebuild.</summary>
         Public Class SBar
-            Friend Changed As Action
-            Private _style As ScrollBarStyleEnum
-            ''' <summary>None hides the bar; only the last split shows a vertical one.</summary>
             Public Property Style As ScrollBarStyleEnum
-                Get
-                    Return _style
-                End Get
-                Set(value As ScrollBarStyleEnum)
-                    _style = value : Changed?.Invoke()
-                End Set
-            End Property
         End Class
     End Namespace
 
@@ -309,9 +282,8 @@ Namespace C1.Win.C1TrueDBGrid
     End Namespace
 
     ''' <summary>
-    ''' The grid. Changes to columns, splits, display columns and binding only mark it dirty; the
-    ''' DataGridViews are rebuilt when the grid is or becomes visible, on its next paint or layout,
-    ''' or on Refresh, so that many hidden grids stay cheap to set up.
+    ''' Changes only mark the grid dirty; its DataGridViews are rebuilt when it is or becomes visible,
+    ''' on its next paint, or on Refresh, so that many hidden grids stay cheap to set up.
     ''' </summary>
     Public Class C1TrueDBGrid
         Inherits BaseGrid.Frame
@@ -343,7 +315,6 @@ Namespace C1.Win.C1TrueDBGrid
             Splits = New SplitCollection(_splitList)
         End Sub
 
-        ''' <summary>Inserts a new split, with every column visible, before the split at index.</summary>
         Public Sub InsertHorizontalSplit(index As Integer)
             _splitList.Insert(Math.Max(0, Math.Min(index, _splitList.Count)), New Split(Me))
             MarkDirty()
@@ -394,10 +365,7 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
-        ''' <summary>
-        ''' Value at a row of the bound list (as shown, so a DataView's filter and sort count) and in
-        ''' the column at index col of Columns; DBNull when the column has no field in the source.
-        ''' </summary>
+        ''' <summary>Value at a row of the list as shown, in the field of Columns(col), or DBNull.</summary>
         Default Public ReadOnly Property Item(row As Integer, col As Integer) As Object
             Get
                 Return GetValue(row, Columns(col).DataField)
@@ -446,7 +414,7 @@ Namespace C1.Win.C1TrueDBGrid
             Finally
                 _busy -= 1
             End Try
-            If Not _building Then InvalidateViews()
+            InvalidateViews()
         End Sub
 
         Private Sub TableColumnChanging(sender As Object, e As DataColumnChangeEventArgs)
@@ -495,9 +463,7 @@ Namespace C1.Win.C1TrueDBGrid
             _dirty = False : _building = True : _busy += 1 : _top = 0
             SuspendLayout()
             Try
-                Dim old As List(Of Control) = Controls.Cast(Of Control).ToList()
-                Controls.Clear()
-                For Each c As Control In old
+                For Each c As Control In Controls.Cast(Of Control).ToList()
                     c.Dispose()
                 Next
                 For Each s As Split In _splitList
@@ -528,6 +494,7 @@ Namespace C1.Win.C1TrueDBGrid
                     AddHandler g.CellFormatting, AddressOf ViewCellFormatting
                     AddHandler g.CellValueChanged, AddressOf ViewCellValueChanged
                     AddHandler g.DataError, AddressOf ViewDataError
+                    AddHandler g.EditingControlShowing, AddressOf ViewEditing
                     AddHandler g.Scroll, AddressOf ViewMoved
                     AddHandler g.Paint, AddressOf ViewMoved
                     Controls.Add(g)
@@ -578,11 +545,6 @@ Namespace C1.Win.C1TrueDBGrid
             MyBase.OnVisibleChanged(e)
         End Sub
 
-        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
-            If Visible Then EnsureBuilt()
-            MyBase.OnLayout(e)
-        End Sub
-
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             EnsureBuilt()
             MyBase.OnPaint(e)
@@ -614,6 +576,23 @@ Namespace C1.Win.C1TrueDBGrid
             If s.MarqueeStyle <> MarqueeEnum.HighlightRow Then
                 e.CellStyle.SelectionForeColor = st.ForeColor : e.CellStyle.SelectionBackColor = st.BackColor
             End If
+        End Sub
+
+        ''' <summary>
+        ''' Under mono a window waiting in a DoEvents loop gets no dialog keys, so Enter and Tab would
+        ''' not end an edit: the editing box ends it itself and moves to the next cell.
+        ''' </summary>
+        Private Sub ViewEditing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+            RemoveHandler e.Control.KeyDown, AddressOf EditKeyDown
+            AddHandler e.Control.KeyDown, AddressOf EditKeyDown
+        End Sub
+
+        Private Sub EditKeyDown(sender As Object, e As KeyEventArgs)
+            If e.KeyCode <> Keys.Enter AndAlso e.KeyCode <> Keys.Tab Then Return
+            Dim g As DataGridView = CType(sender, IDataGridViewEditingControl).EditingControlDataGridView
+            g.EndEdit()
+            Dim c As DataGridViewCell = g.CurrentCell
+            If c IsNot Nothing AndAlso c.ColumnIndex < g.ColumnCount - 1 Then g.CurrentCell = g(c.ColumnIndex + 1, c.RowIndex)
         End Sub
 
         ''' <summary>
