@@ -22,9 +22,13 @@ Friend Module Archivio
     End Function
 
     ''' <summary>
-    ''' Writes the table to the file, creating its folder when missing.
+    ''' Writes the table to the file, creating its folder when missing. Dates are written as they are,
+    ''' with no time zone, so a file reads the same anywhere.
     ''' </summary>
     Friend Sub Scrivi(ByVal Percorso As String, ByVal Tabella As DataTable)
+        For Each Colonna As DataColumn In Tabella.Columns
+            If Colonna.DataType Is GetType(Date) Then Colonna.DateTimeMode = DataSetDateTime.Unspecified
+        Next
         Directory.CreateDirectory(Path.GetDirectoryName(Percorso))
         Dim Insieme As New DataSet("Dati")
         Insieme.Tables.Add(Tabella)

@@ -34,7 +34,7 @@ Public Class CommesseDefinite
             Coppie.Rows.Add(Data.Date, Integer.Parse(Coppia.Split("#"c)(0)), Integer.Parse(Coppia.Split("#"c)(1)))
         Next
         Coppie.AcceptChanges()
-        ScriviSenzaFuso(PercorsoAnno(ConfigurazioniSoftware, Data.Year, "CommesseDefinite.xml"), Coppie)
+        Archivio.Scrivi(PercorsoAnno(ConfigurazioniSoftware, Data.Year, "CommesseDefinite.xml"), Coppie)
     End Sub
 
 End Class

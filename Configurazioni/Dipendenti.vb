@@ -159,14 +159,4 @@ Friend Module Campi
         Return IO.Path.Combine(Configurazione.PercorsoFilesDB & Anno.ToString, NomeFile)
     End Function
 
-    ''' <summary>
-    ''' Dates are written as they are, with no time zone, so a file reads the same anywhere.
-    ''' </summary>
-    Friend Sub ScriviSenzaFuso(ByVal Percorso As String, ByVal Tabella As DataTable)
-        For Each Colonna As DataColumn In Tabella.Columns
-            If Colonna.DataType Is GetType(Date) Then Colonna.DateTimeMode = DataSetDateTime.Unspecified
-        Next
-        Archivio.Scrivi(Percorso, Tabella)
-    End Sub
-
 End Module

@@ -60,7 +60,7 @@ Public Class Ore
             End With
         Next
         Ore.AcceptChanges()
-        ScriviSenzaFuso(PercorsoAnno(ConfigurazioniSoftware, Anno, "Ore.xml"), Ore)
+        Archivio.Scrivi(PercorsoAnno(ConfigurazioniSoftware, Anno, "Ore.xml"), Ore)
     End Sub
 
     ''' <summary>
