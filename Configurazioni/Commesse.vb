@@ -46,7 +46,6 @@ Public Class CommessaClass
     ''' Started on or before the date and not ended before it; a missing date leaves it open.
     ''' </summary>
     Public Function IsAttiva(ByVal Data As Date) As Boolean
-        Return (Not DataInizio.HasValue OrElse DataInizio.Value <= Data.Date) AndAlso
-               (Not DataFine.HasValue OrElse DataFine.Value >= Data.Date)
+        Return NelPeriodo(DataInizio, DataFine, Data)
     End Function
 End Class

@@ -94,8 +94,7 @@ Public Class DipendenteClass
     ''' Hired on or before the date and not left before it; a missing date doesn't restrict.
     ''' </summary>
     Public Function IsAttivo(ByVal Data As Date) As Boolean
-        Return (Not DataAssunzione.HasValue OrElse DataAssunzione.Value <= Data.Date) AndAlso
-               (Not DataCessazione.HasValue OrElse DataCessazione.Value >= Data.Date)
+        Return NelPeriodo(DataAssunzione, DataCessazione, Data)
     End Function
 End Class
 
@@ -150,6 +149,13 @@ Friend Module Campi
             Codici.Add(Integer.Parse(Codice.Trim))
         Next
         Return Codici
+    End Function
+
+    ''' <summary>
+    ''' The date lies from Inizio to Fine, both included; a missing end leaves that side open.
+    ''' </summary>
+    Friend Function NelPeriodo(ByVal Inizio As Date?, ByVal Fine As Date?, ByVal Data As Date) As Boolean
+        Return (Not Inizio.HasValue OrElse Inizio.Value <= Data.Date) AndAlso (Not Fine.HasValue OrElse Fine.Value >= Data.Date)
     End Function
 
     ''' <summary>

@@ -7,11 +7,9 @@ Public Class DatiTests
     ''' A new data folder holding the given files (name relative to the folder, then its rows).
     ''' </summary>
     Private Shared Function Dati(ParamArray File_Righe() As String) As ConfigurazioniSoftware
-        Dim Cartella As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
+        Dim Cartella As String = NuovaCartella()
         For A As Integer = 0 To File_Righe.Length - 1 Step 2
-            Dim Percorso As String = IO.Path.Combine(Cartella, File_Righe(A))
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(Percorso))
-            IO.File.WriteAllText(Percorso, "<Dati>" & File_Righe(A + 1) & "</Dati>")
+            Scrivi(Cartella, File_Righe(A), File_Righe(A + 1))
         Next
         Return New ConfigurazioniSoftware(Cartella)
     End Function

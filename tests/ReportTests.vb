@@ -8,27 +8,21 @@ Public Class ReportTests
     ''' March 2026 (with no job for the days off) and one in April.
     ''' </summary>
     Private Shared Function Dati() As ConfigurazioniSoftware
-        Dim Cartella As String = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
-        IO.Directory.CreateDirectory(IO.Path.Combine(Cartella, "2026"))
-        IO.File.WriteAllText(IO.Path.Combine(Cartella, "Dipendenti.xml"), "<Dati>" &
-            "<Dipendente><Codice>1</Codice><Cognome>Rossi</Cognome><Nome>Mario</Nome></Dipendente>" &
-            "<Dipendente><Codice>2</Codice><Cognome>Bianchi</Cognome><Nome>Anna</Nome></Dipendente></Dati>")
-        IO.File.WriteAllText(IO.Path.Combine(Cartella, "Orari.xml"), "<Dati>" &
-            "<Orario><Codice>1</Codice><Descrizione>Ordinario</Descrizione><HasGiorniDefinition>false</HasGiorniDefinition></Orario>" &
-            "<Orario><Codice>2</Codice><Descrizione>Ferie</Descrizione><HasGiorniDefinition>true</HasGiorniDefinition></Orario></Dati>")
-        IO.File.WriteAllText(IO.Path.Combine(Cartella, "Commesse.xml"), "<Dati>" &
-            "<Commessa><Codice>10</Codice><Descrizione>Cantiere</Descrizione></Commessa>" &
-            "<Commessa><Codice>20</Codice><Descrizione>Ufficio</Descrizione></Commessa></Dati>")
-        IO.File.WriteAllText(IO.Path.Combine(Cartella, "2026", "Ore.xml"), "<Dati>" &
-            Ora("03-02", 1, 10, 1, 0, 7, 45) & Ora("03-02", 1, 20, 1, 0, 0, 30) & Ora("03-03", 1, 10, 1, 0, 8, 0) &
-            Ora("03-04", 1, 0, 2, 1, 0, 0) & Ora("03-05", 1, 0, 2, 1, 0, 0) & Ora("03-03", 2, 20, 1, 0, 4, 0) &
-            Ora("04-01", 1, 10, 1, 0, 8, 0) & "</Dati>")
+        Dim Cartella As String = NuovaCartella()
+        Scrivi(Cartella, "Dipendenti.xml",
+               "<Dipendente><Codice>1</Codice><Cognome>Rossi</Cognome><Nome>Mario</Nome></Dipendente>",
+               "<Dipendente><Codice>2</Codice><Cognome>Bianchi</Cognome><Nome>Anna</Nome></Dipendente>")
+        Scrivi(Cartella, "Orari.xml",
+               "<Orario><Codice>1</Codice><Descrizione>Ordinario</Descrizione><HasGiorniDefinition>false</HasGiorniDefinition></Orario>",
+               "<Orario><Codice>2</Codice><Descrizione>Ferie</Descrizione><HasGiorniDefinition>true</HasGiorniDefinition></Orario>")
+        Scrivi(Cartella, "Commesse.xml",
+               "<Commessa><Codice>10</Codice><Descrizione>Cantiere</Descrizione></Commessa>",
+               "<Commessa><Codice>20</Codice><Descrizione>Ufficio</Descrizione></Commessa>")
+        Scrivi(Cartella, "2026/Ore.xml",
+               Ora("2026-03-02", 1, 10, 1, 0, 7, 45), Ora("2026-03-02", 1, 20, 1, 0, 0, 30), Ora("2026-03-03", 1, 10, 1, 0, 8, 0),
+               Ora("2026-03-04", 1, 0, 2, 1, 0, 0), Ora("2026-03-05", 1, 0, 2, 1, 0, 0), Ora("2026-03-03", 2, 20, 1, 0, 4, 0),
+               Ora("2026-04-01", 1, 10, 1, 0, 8, 0))
         Return New ConfigurazioniSoftware(Cartella)
-    End Function
-
-    Private Shared Function Ora(ByVal Giorno As String, ByVal Dipendente As Integer, ByVal Commessa As Integer, ByVal Codice As Integer, ByVal Giorni As Integer, ByVal Ore As Integer, ByVal Minuti As Integer) As String
-        Return String.Format("<Ora><Data>2026-{0}</Data><Dipendente>{1}</Dipendente><Commessa>{2}</Commessa><CodiceOrario>{3}</CodiceOrario>" &
-                             "<Giorni>{4}</Giorni><Ore>{5}</Ore><Minuti>{6}</Minuti></Ora>", Giorno, Dipendente, Commessa, Codice, Giorni, Ore, Minuti)
     End Function
 
     ''' <summary>
