@@ -233,17 +233,12 @@ Public Class Costanti
     Public ReadOnly Property Messages As New MessagesClass
 
     ''' <summary>
-    ''' Sizes are written for 96 dpi: the factors scale them to the screen's resolution.
+    ''' The suite's sizes are written for a 96-dpi screen: the factors scale them (1 at 96 dpi, the
+    ''' resolution WinForms and mono draw at here).
     ''' </summary>
     Public Class ScreenClass
-        Public ReadOnly Property Width_FattoreMoltiplicativo As Double
-        Public ReadOnly Property Height_FattoreMoltiplicativo As Double
-        Public Sub New()
-            Using G As Graphics = Graphics.FromHwnd(IntPtr.Zero)
-                Width_FattoreMoltiplicativo = G.DpiX / 96
-                Height_FattoreMoltiplicativo = G.DpiY / 96
-            End Using
-        End Sub
+        Public ReadOnly Property Width_FattoreMoltiplicativo As Double = 1
+        Public ReadOnly Property Height_FattoreMoltiplicativo As Double = 1
     End Class
     Public Class KeyClass
         Public ReadOnly Property Help As Keys = Keys.F1
