@@ -50,7 +50,8 @@ Public Class ReportConfig_New
 
         If TipoDiStampa = valTipoDiStampa.PRINTER Then
             Documento.Print()
-            Me.Close()
+            ' A result ends the modal window; Close is refused while the dialog that opened it is the active form.
+            Me.DialogResult = DialogResult.OK
             Exit Sub
         End If
 

@@ -174,20 +174,32 @@ Public Class LavoriTests
         Dim Inizio As Date = Now.AddSeconds(-1)
         Dim Stampati As Func(Of Integer) = Function() If(Directory.Exists(CartellaPdf), Array.FindAll(Directory.GetFiles(CartellaPdf, "*.pdf"), Function(F) File.GetLastWriteTime(F) >= Inizio).Length, 0)
         Dim Anteprime As New List(Of Integer)
+        Dim RimastiAperti As Integer = 0
         For Each Uscita As String In {"tlbBtnVideo", "tlbBtnStampa"}
             Quando("Stampa",
                 Sub(S)
                     For Each Opzione As String In {"optStampaDipendente", "optStampaCommessa"}
                         Campo(Of MyRadioButton)(S, Opzione).Checked = True
+                        Dim Controllo As Timer
                         If Uscita = "tlbBtnVideo" Then
-                            Quando("ReportConfig_New",
+                            Controllo = Quando("ReportConfig_New",
                                 Sub(R)
                                     Dim Anteprima As PrintPreviewControl = Viste_Anteprima(R)
                                     Anteprime.Add(If(Anteprima Is Nothing OrElse Anteprima.Document Is Nothing, 0, 1))
                                     R.Close()
                                 End Sub)
+                        Else
+                            ' The dialog active, as after the user's click: a report window shown
+                            ' after printing with no result that ends it is counted, then ended.
+                            Attiva(S)
+                            Controllo = Quando("ReportConfig_New",
+                                Sub(R)
+                                    If R.DialogResult = DialogResult.None Then RimastiAperti += 1
+                                    R.DialogResult = DialogResult.Cancel
+                                End Sub)
                         End If
                         Campo(Of MyButton)(S, "btnOK").PerformClick()
+                        Controllo.Stop()
                     Next
                     S.Close()
                 End Sub)
@@ -195,6 +207,7 @@ Public Class LavoriTests
             Invoca(Finestra, "tlbStandard_ButtonClick", Pulsante.Parent, New ToolBarButtonClickEventArgs(Pulsante))
         Next
         Assert.Equal({1, 1}, Anteprime)
+        Assert.Equal(0, RimastiAperti)
         Dim Attesa As Date = Now.AddSeconds(60)
         While Stampati() < 2 AndAlso Now < Attesa
             Threading.Thread.Sleep(500)

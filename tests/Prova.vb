@@ -79,8 +79,9 @@ Friend Module Prova
     ''' <summary>
     ''' Runs the action once, on the first shown window whose class has that name (the timer keeps
     ''' running inside the modal loops the program opens; mono's message box is MessageBoxForm).
+    ''' Stopping the timer it returns cancels the action.
     ''' </summary>
-    Friend Sub Quando(ByVal NomeClasse As String, ByVal Azione As Action(Of Form))
+    Friend Function Quando(ByVal NomeClasse As String, ByVal Azione As Action(Of Form)) As Timer
         Dim Orologio As New Timer With {.Interval = 100}
         AddHandler Orologio.Tick,
             Sub()
@@ -93,6 +94,16 @@ Friend Module Prova
                 Next
             End Sub
         Orologio.Start()
+        Return Orologio
+    End Function
+
+    ''' <summary>
+    ''' Makes the window the active one as a user's click (or a window manager) does: the X input
+    ''' focus on it, through mono's own call, since mono reads the active window from the X server.
+    ''' </summary>
+    Friend Sub Attiva(ByVal Finestra As Form)
+        Dim X11 As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+        X11.GetMethod("XSetInputFocus", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {X11.GetField("DisplayHandle", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), Finestra.Handle, Nothing, IntPtr.Zero})
     End Sub
 
     ''' <summary>
