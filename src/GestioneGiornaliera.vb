@@ -355,11 +355,12 @@ Public Class GestioneGiornaliera
         End If
     End Sub
     ''' <summary>
-    ''' Releases the grid's table and marks the form closed.
+    ''' Releases the grid's table and the background image, and marks the form closed.
     ''' </summary>
     Private Sub Form_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
         'Rilascio gli handle del componente
         dtGestione.Dispose()
+        If Not Me.BackgroundImage Is Nothing Then Me.BackgroundImage.Dispose()
 
         ' Forces a full collection and waits for finalizers before IsOpen turns False, so the
         ' released resources are reclaimed before the form reports itself gone.
@@ -961,6 +962,9 @@ Public Class GestioneGiornaliera
 
                         'Inserisco le ore
                         '--------------------------------------------------
+                        ' A job or hour type with no column on this sheet (a job no longer active,
+                        ' an hour type not valid for the job) gets no standard hours.
+                        If Not dtGestione.Columns.Contains("Ore_" & strColumnOreName) Then Continue For
                         Dim dRow As DataRow = DswViewOreStd(0).Row
                         ' Standard hours overwrite the cell and add to the row totals. Day-based
                         ' values are not prefilled.
@@ -1238,19 +1242,16 @@ Public Class GestioneGiornaliera
                 StdColWidth = 45
             End If
 
-            Dim LarghezzaSplit As Integer = 0
-            Dim SplitPrec As Integer = -1
+            ' Visible width of each split reached so far. The columns come kind by kind (days, hours,
+            ' minutes), so those of one split are not consecutive.
+            Dim LarghezzaSplit As New Dictionary(Of Integer, Integer)
             For Each objStd As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
                 Dim colField As String = objStd.DataField
                 ' Only Giorni_, Ore_ and Minuti_ columns are shown or hidden per selection. "@"
                 ' totals columns only get the standard width.
                 If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
-                    ' LarghezzaSplit restarts whenever the walk reaches a column of a different
-                    ' split, since it measures the visible width of one split at a time.
-                    If objStd.Split <> SplitPrec Then 'Cambiato split
-                        SplitPrec = objStd.Split
-                        LarghezzaSplit = 0
-                    End If
+                    ' A split's width starts at 0 when the walk reaches its first column.
+                    If Not LarghezzaSplit.ContainsKey(objStd.Split) Then LarghezzaSplit.Add(objStd.Split, 0)
 
                     Dim ColumnCommessaName() As String = colField.Split("_"c)
                     ' In compact names the second part is the job code, for example "5" in
@@ -1275,9 +1276,9 @@ Public Class GestioneGiornaliera
                         Else
                             gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = StdColWidth
                             'Aumento la grandezza dello split cui appartiene la colonna
-                            LarghezzaSplit += StdColWidth
+                            LarghezzaSplit(objStd.Split) += StdColWidth
                             ' Each visible column widens its split by one column width.
-                            gridGestione.Splits(objStd.Split).SplitSize = LarghezzaSplit
+                            gridGestione.Splits(objStd.Split).SplitSize = LarghezzaSplit(objStd.Split)
                         End If
 
                         gridGestione.Splits(objStd.Split).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
@@ -1331,12 +1332,17 @@ Public Class GestioneGiornaliera
             Dsw = New DataView(dtGestione, xVisibleCommessa.ToString, String.Empty, DataViewRowState.CurrentRows)
             gridGestione.SetDataBinding(Dsw, "", True)
 
+            Dim SplitAzzerati As New List(Of Integer)
             For Each objStd As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
                 Dim colField As String = objStd.DataField
                 If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
-                    ' Every hour split starts at zero size and grows by one width per visible
-                    ' column below.
-                    gridGestione.Splits(objStd.Split).SplitSize = 0
+                    ' Every hour split starts at zero size at its first column (the columns come
+                    ' kind by kind, so those of one split are not consecutive) and grows by one
+                    ' width per visible column below.
+                    If Not SplitAzzerati.Contains(objStd.Split) Then
+                        SplitAzzerati.Add(objStd.Split)
+                        gridGestione.Splits(objStd.Split).SplitSize = 0
+                    End If
 
                     'Se è selezionato un orario singolo filtro col codice dell'orario presente nel nome della colonna;
                     'se il valore selezionato vale -1 non c'è un orario selezionato e quindi non filtro
@@ -1419,7 +1425,7 @@ Public Class GestioneGiornaliera
     End Sub
     ''' <summary>
     ''' Opens the totals window modally with a wait cursor, which returns to the default once the
-    ''' window closes.
+    ''' window closes and is disposed.
     ''' </summary>
     Private Sub btnTotali_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
@@ -1431,6 +1437,7 @@ Public Class GestioneGiornaliera
             ' currently in the grid.
             .dtGestione = dtGestione
             .ShowDialog()
+            .Dispose()
         End With
 
         Me.Cursor = Windows.Forms.Cursors.Default
@@ -1523,9 +1530,9 @@ Public Class GestioneGiornaliera
                                 '----------
                                 If dRow(objStd.ColumnName) IsNot DBNull.Value Then
                                     t.Giorni = CDbl(dRow(objStd.ColumnName))
-                                    ' A day entry is kept when it is positive or the row has a
-                                    ' note. Zero or negative days without a note are dropped.
-                                    If t.Giorni > 0 OrElse t.Note.Length > 0 Then
+                                    ' A day entry is kept when it is not zero (a negative one is a
+                                    ' correction) or the row has a note.
+                                    If t.Giorni <> 0 OrElse t.Note.Length > 0 Then
                                         TotaleOre.Add(t)
                                     End If
                                 End If
@@ -1544,11 +1551,11 @@ Public Class GestioneGiornaliera
                                     t.Minuti = CInt(dRow(objStd.ColumnName.Replace("Ore", "Minuti")))
                                 End If
 
-                                ' An entry is kept when hours or minutes are positive or the row
-                                ' has a note. A row with a note therefore yields one entry per
-                                ' hour column, each carrying the note, even where the cells are
-                                ' empty.
-                                If t.Ore > 0 OrElse t.Minuti > 0 OrElse t.Note.Length > 0 Then
+                                ' An entry is kept when hours (negative for a correction) or
+                                ' minutes are not zero or the row has a note. A row with a note
+                                ' therefore yields one entry per hour column, each carrying the
+                                ' note, even where the cells are empty.
+                                If t.Ore <> 0 OrElse t.Minuti > 0 OrElse t.Note.Length > 0 Then
                                     TotaleOre.Add(t)
                                 End If
                             End If

@@ -119,12 +119,13 @@ Public Class GestioneGiornaliera_Totali
     End Sub
 
     ''' <summary>
-    ''' Only the two summary tables are disposed here. dtGestione is supplied from outside through
-    ''' the property and is left alone.
+    ''' Only the two summary tables and the background image are disposed here. dtGestione is
+    ''' supplied from outside through the property and is left alone.
     ''' </summary>
     Private Sub Form_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         Me.dtTotaliDipendente.Dispose()
         Me.dtTotaliCommessa.Dispose()
+        If Not Me.BackgroundImage Is Nothing Then Me.BackgroundImage.Dispose()
     End Sub
 #End Region
 #Region "Definzione grid"

@@ -356,6 +356,7 @@ Partial Public Class GestioneMensile
     Private Sub Form_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         IsOpen = False
+        If Not BackgroundImage Is Nothing Then BackgroundImage.Dispose()
         Me.Dispose()
 
     End Sub
@@ -486,19 +487,22 @@ Partial Public Class GestioneMensile
     End Sub
 
     ''' <summary>
-    ''' An empty year does nothing. The data is reloaded only when the year or month differs from
-    ''' the last loaded pair, and the pair is then recorded.
+    ''' An empty year, or one that is not a year number, does nothing. The data is reloaded only
+    ''' when the year or month differs from the last loaded pair, and the pair is then recorded;
+    ''' otherwise the calendar, hidden by a change of month or year, is shown again.
     ''' </summary>
     Private Sub btnVisualizza_Click(sender As Object, e As EventArgs)
 
         If cmbAnno.Text.Trim.Length = 0 Then Exit Sub
+        Dim AnnoDigitato As Integer
+        If Not Integer.TryParse(cmbAnno.Text, AnnoDigitato) OrElse AnnoDigitato < 1 Then Exit Sub
 
         Me.Cursor = Cursors.WaitCursor
 
         MeseConsiderato = DirectCast(cmbMese.SelectedValue, Integer)
         AnnoConsiderato = cmbAnno.Text
 
-        If AnnoConsiderato <> AnnoOld OrElse MeseConsiderato <> MeseOld Then AggiornaGrid()
+        If AnnoConsiderato <> AnnoOld OrElse MeseConsiderato <> MeseOld Then AggiornaGrid() Else panelMese.Visible = True
 
         MeseOld = MeseConsiderato
         AnnoOld = AnnoConsiderato
@@ -680,7 +684,8 @@ Partial Public Class GestioneMensile
 
     ''' <summary>
     ''' Print and preview open the Stampa dialog with the button Tag as the output kind. Month and
-    ''' year come from the combos at that moment, so the year text must be a number.
+    ''' year come from the combos at that moment; a year text that is not a year number is not
+    ''' passed, and the dialog then shows the current year.
     ''' </summary>
     Private Sub tlbStandard_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
 
@@ -692,7 +697,8 @@ Partial Public Class GestioneMensile
                     .ConfigurazioniSoftware = Me.ConfigurazioniSoftware
                     .OutputStampa = e.Button.Tag.ToString
                     .MeseVisualizzato = DirectCast(cmbMese.SelectedValue, Integer)
-                    .AnnoVisualizzato = Integer.Parse(cmbAnno.Text)
+                    Dim AnnoDigitato As Integer
+                    If Integer.TryParse(cmbAnno.Text, AnnoDigitato) AndAlso AnnoDigitato > 0 Then .AnnoVisualizzato = AnnoDigitato
                     .ShowDialog()
                 End With
                 Me.Cursor = Cursors.Default

@@ -92,7 +92,7 @@ Public Class MyGrid_GestioneGiornaliera
             ' For an hours column, LawnGreen needs a non-empty cell to its left and a value
             ' above zero in the cell itself; a positive value alone gives LightCyan; anything
             ' else gives White.
-            If (Not Me(e.Row, e.Col - 1) Is DBNull.Value) AndAlso (Me(e.Row, e.Col - 1).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col)) > 0 Then
+            If (Not Me(e.Row, e.Col - 1) Is DBNull.Value) AndAlso (Me(e.Row, e.Col - 1).ToString.Length <> 0) AndAlso (Not Me(e.Row, e.Col) Is DBNull.Value) AndAlso (Me(e.Row, e.Col).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col)) > 0 Then
                 CellStyle.ForeColor = Color.Black
                 CellStyle.BackColor = Color.LawnGreen
             ElseIf (Not Me(e.Row, e.Col) Is DBNull.Value) AndAlso (Me(e.Row, e.Col).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col)) > 0 Then

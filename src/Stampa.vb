@@ -214,6 +214,7 @@ Public Class Stampa
     End Sub
     Private Sub Stampa_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
         'Dispose
+        If Not Me.BackgroundImage Is Nothing Then Me.BackgroundImage.Dispose()
         MyBase.Dispose()
     End Sub
 
@@ -304,11 +305,12 @@ Public Class Stampa
     End Sub
 
     ''' <summary>
-    ''' Dispatches on the selected option; when neither the employee option nor the job option
-    ''' is checked, nothing happens. The dialog stays open afterwards, so several prints can be
-    ''' made in a row.
+    ''' Dispatches on the selected option; when the year box is empty, or neither the employee
+    ''' option nor the job option is checked, nothing happens. The dialog stays open afterwards, so
+    ''' several prints can be made in a row.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
+        If txtAnno.Text.Trim.Length = 0 Then Exit Sub
         If optStampaDipendente.Checked Then
             StampaPerDipendente()
             Exit Sub
@@ -321,7 +323,7 @@ Public Class Stampa
     ''' <summary>
     ''' Passes month, year and output target to a new report window, shows it modally, and
     ''' disposes it once it is closed. The combo's value must be a boxed Integer for DirectCast,
-    ''' and an empty or non-numeric year makes Integer.Parse throw a FormatException.
+    ''' and btnOK_Click calls it only with a year in the box.
     ''' </summary>
     Private Sub StampaPerDipendente()
         Dim MyReport As Reports.ReportConfig_New

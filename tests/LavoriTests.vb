@@ -49,6 +49,19 @@ Public Class LavoriTests
         Assert.Equal("Rossi Mario=0, Verdi Luca=0, Bianchi Anna=1", Giorno(Finestra, 8))
         Assert.Equal("Bianchi Anna=0, Rossi Mario=0", Giorno(Finestra, 25))
         Assert.False(Campo(Of MyLabel())(Finestra, "lblData")(5).Visible)
+        ' another month hides the calendar; the loaded month chosen again shows it again
+        Dim Calendario As MyPanel = Campo(Of MyPanel)(Finestra, "panelMese")
+        Campo(Of MyComboBox)(Finestra, "cmbMese").SelectedValue = 10
+        Assert.False(Calendario.Visible)
+        Campo(Of MyComboBox)(Finestra, "cmbMese").SelectedValue = 11
+        Campo(Of MyButton)(Finestra, "btnVisualizza").PerformClick()
+        Assert.True(Calendario.Visible)
+        ' a year that is not a year number loads nothing
+        For Each Anno As String In {"abc", "0"}
+            Campo(Of MyComboBox)(Finestra, "cmbAnno").Text = Anno
+            Campo(Of MyButton)(Finestra, "btnVisualizza").PerformClick()
+        Next
+        Assert.Equal("Bianchi Anna=0, Verdi Luca=8, Rossi Mario=8.25", Giorno(Finestra, 7))
         Finestra.Close()
     End Sub
 
@@ -60,12 +73,15 @@ Public Class LavoriTests
                 Dim Rossi As DataRow = Riga(Foglio, "Rossi Mario")
                 Dim Bianchi As DataRow = Riga(Foglio, "Bianchi Anna")
                 Assert.Equal("7 45 30 8 15", Valori(Rossi, "Ore_10_1", "Minuti_10_1", "Minuti_10_2", "@OreTotale", "@MinutiTotale"))
+                ' none from the standard hours of the ended job 30
                 Assert.Equal("4 30", Valori(Bianchi, "Ore_10_1", "Minuti_10_1"))
                 ImpostaCella(Campo(Of MyDataGrid)(Foglio, "gridGestione"), "Bianchi Anna", "Ore_10_2", 2)
                 Assert.Equal("6 30", Valori(Bianchi, "@OreTotale", "@MinutiTotale"))
+                ' a negative correction is saved too
+                ImpostaCella(Campo(Of MyDataGrid)(Foglio, "gridGestione"), "Rossi Mario", "Ore_20_1", -1)
                 Campo(Of MyButton)(Foglio, "btnOK").PerformClick()
             End Sub)
-        Assert.Equal("Bianchi Anna=6.5, Verdi Luca=8, Rossi Mario=8.25", Giorno(Finestra, 7))
+        Assert.Equal("Bianchi Anna=6.5, Rossi Mario=7.25, Verdi Luca=8", Giorno(Finestra, 7))
         Finestra.Close()
     End Sub
 
@@ -208,6 +224,19 @@ Public Class LavoriTests
         Next
         Assert.Equal({1, 1}, Anteprime)
         Assert.Equal(0, RimastiAperti)
+        ' a year that is not a number is not passed on; OK with an empty year box does nothing
+        Campo(Of MyComboBox)(Finestra, "cmbAnno").Text = "abc"
+        Dim AnnoMostrato As String = Nothing
+        Quando("Stampa",
+            Sub(S)
+                AnnoMostrato = Campo(Of MyNumericBox)(S, "txtAnno").Text
+                Campo(Of MyNumericBox)(S, "txtAnno").Text = ""
+                Campo(Of MyButton)(S, "btnOK").PerformClick()
+                Assert.Equal(Cursors.Default, S.Cursor)
+                S.Close()
+            End Sub)
+        Invoca(Finestra, "tlbStandard_ButtonClick", Campo(Of MyToolBar)(Finestra, "tlbStandard"), New ToolBarButtonClickEventArgs(Campo(Of MyToolBarButton)(Finestra, "tlbBtnVideo")))
+        Assert.Equal(Now.Year.ToString, AnnoMostrato)
         Dim Attesa As Date = Now.AddSeconds(60)
         While Stampati() < 2 AndAlso Now < Attesa
             Threading.Thread.Sleep(500)

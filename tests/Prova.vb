@@ -20,9 +20,10 @@ Friend Module Prova
 
     ''' <summary>
     ''' November 2026 (the 1st is a Sunday): employees Rossi (1) and Bianchi (2), and Verdi (3) who
-    ''' left on the 5th; jobs Cantiere A (10, every employee) and Cantiere B (20, Rossi only); hour
-    ''' types Ordinario (1), Straordinario (2, with an allowance of 1 hour in November for Rossi) and
-    ''' Ferie (3, in days). Monday standard hours: Rossi 8:00 and Bianchi 4:30 on job 10. Saved: on
+    ''' left on the 5th; jobs Cantiere A (10, every employee), Cantiere B (20, Rossi only) and
+    ''' Cantiere C (30, ended in October); hour types Ordinario (1), Straordinario (2, with an
+    ''' allowance of 1 hour in November for Rossi) and Ferie (3, in days). Monday standard hours:
+    ''' Rossi 8:00 and Bianchi 4:30 on job 10, Bianchi 2:00 on the ended job 30. Saved: on
     ''' the 2nd Rossi 7:45 Ordinario and 0:30 Straordinario, Verdi 8:00 (the pair Rossi#10 saved that
     ''' day); on the 3rd Bianchi one day of Ferie.
     ''' </summary>
@@ -38,10 +39,12 @@ Friend Module Prova
                "<Orario><Codice>3</Codice><Descrizione>Ferie</Descrizione><HasGiorniDefinition>true</HasGiorniDefinition><HasResiduo>true</HasResiduo><ColoreTesto>-16777216</ColoreTesto><ColoreSfondo>-16711936</ColoreSfondo></Orario>")
         Scrivi(Cartella, "Commesse.xml",
                "<Commessa><Codice>10</Codice><Descrizione>Cantiere A</Descrizione><OrariValidi>1;2;3</OrariValidi></Commessa>",
-               "<Commessa><Codice>20</Codice><Descrizione>Cantiere B</Descrizione><DipendentiValidi>1</DipendentiValidi><OrariValidi>1;2</OrariValidi></Commessa>")
+               "<Commessa><Codice>20</Codice><Descrizione>Cantiere B</Descrizione><DipendentiValidi>1</DipendentiValidi><OrariValidi>1;2</OrariValidi></Commessa>",
+               "<Commessa><Codice>30</Codice><Descrizione>Cantiere C</Descrizione><DataFine>2026-10-31</DataFine><OrariValidi>1</OrariValidi></Commessa>")
         Scrivi(Cartella, "OrariStandard.xml",
                "<OrarioStandard><Dipendente>1</Dipendente><Commessa>10</Commessa><Giorno>1</Giorno><CodiceOrario>1</CodiceOrario><Ore>8</Ore><Minuti>0</Minuti></OrarioStandard>",
-               "<OrarioStandard><Dipendente>2</Dipendente><Commessa>10</Commessa><Giorno>1</Giorno><CodiceOrario>1</CodiceOrario><Ore>4</Ore><Minuti>30</Minuti></OrarioStandard>")
+               "<OrarioStandard><Dipendente>2</Dipendente><Commessa>10</Commessa><Giorno>1</Giorno><CodiceOrario>1</CodiceOrario><Ore>4</Ore><Minuti>30</Minuti></OrarioStandard>",
+               "<OrarioStandard><Dipendente>2</Dipendente><Commessa>30</Commessa><Giorno>1</Giorno><CodiceOrario>1</CodiceOrario><Ore>2</Ore><Minuti>0</Minuti></OrarioStandard>")
         Scrivi(Cartella, "OrariResidui.xml",
                "<OrarioResiduo><Dipendente>1</Dipendente><OrarioCodice>2</OrarioCodice><DataDa>2026-11-01</DataDa><DataA>2026-11-30</DataA><Giorni>0</Giorni><Ore>1</Ore><Minuti>0</Minuti></OrarioResiduo>")
         Scrivi(Cartella, "2026/Ore.xml",
