@@ -245,11 +245,11 @@ Public Class GestioneGiornaliera_Totali
 
                 ' This column is bound to the Giorni field. A schedule with a days definition
                 ' shows only days; a schedule without one shows hours and minutes.
-                Dim OreColonna As New MyDataGridNumericColumn
-                With OreColonna
+                Dim GiorniColonna As New MyDataGridNumericColumn
+                With GiorniColonna
                     If orarioConfigurazione.HasGiorniDefinition Then
                         .IndiceDescrizione = 724
-                        CType(OreColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "Giorni_" & IDOrario
+                        .DataField = "Giorni_" & IDOrario
                         ' indiceLayer + 1 is the split this schedule gets once indiceLayer is
                         ' incremented below. With IDs 3 and 5, schedule 3 goes to split 1 and
                         ' schedule 5 to split 2.
@@ -258,73 +258,73 @@ Public Class GestioneGiornaliera_Totali
                         .Visibile = False
                     End If
                 End With
-                lstGiorniColumn.Add(OreColonna)
+                lstGiorniColumn.Add(GiorniColonna)
 
                 ' A twin column with the same binding and split for the job-order grid. When the
                 ' first column is hidden, this twin is hidden too.
+                Dim GiorniTotaleColonnaOrario As New MyDataGridNumericColumn
+                With GiorniTotaleColonnaOrario
+                    If GiorniColonna.Visibile Then
+                        .IndiceDescrizione = GiorniColonna.IndiceDescrizione
+                        .DataField = GiorniColonna.DataField
+                        .Split = GiorniColonna.Split
+                    Else
+                        .Visibile = GiorniColonna.Visibile
+                    End If
+                End With
+                lstGiorniTotaleColumn.Add(GiorniTotaleColonnaOrario)
+
+                ' This column is bound to the Ore field and is shown only for schedules without a
+                ' days definition.
+                Dim OreColonna As New MyDataGridNumericColumn
+                With OreColonna
+                    If orarioConfigurazione.HasGiorniDefinition = False Then
+                        .IndiceDescrizione = 701
+                        .DataField = "Ore_" & IDOrario
+                        .Split = indiceLayer + 1
+                    Else
+                        .Visibile = False
+                    End If
+                End With
+                lstOreColumn.Add(OreColonna)
+
                 Dim OreTotaleColonnaOrario As New MyDataGridNumericColumn
                 With OreTotaleColonnaOrario
                     If OreColonna.Visibile Then
                         .IndiceDescrizione = OreColonna.IndiceDescrizione
-                        CType(OreTotaleColonnaOrario, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = CType(OreColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField
+                        .DataField = OreColonna.DataField
                         .Split = OreColonna.Split
                     Else
                         .Visibile = OreColonna.Visibile
                     End If
                 End With
-                lstGiorniTotaleColumn.Add(OreTotaleColonnaOrario)
+                lstOreTotaleColumn.Add(OreTotaleColonnaOrario)
 
-                ' This column is bound to the Ore field and is shown only for schedules without a
-                ' days definition.
+                ' This column is bound to the Minuti field and follows the same visibility rule as
+                ' the hours column above.
                 Dim MinutiColonna As New MyDataGridNumericColumn
                 With MinutiColonna
                     If orarioConfigurazione.HasGiorniDefinition = False Then
-                        .IndiceDescrizione = 701
-                        CType(MinutiColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "Ore_" & IDOrario
+                        .IndiceDescrizione = 702
+                        .DataField = "Minuti_" & IDOrario
                         .Split = indiceLayer + 1
                     Else
                         .Visibile = False
                     End If
                 End With
-                lstOreColumn.Add(MinutiColonna)
+                lstMinutiColumn.Add(MinutiColonna)
 
                 Dim MinutiTotaleColonnaOrario As New MyDataGridNumericColumn
                 With MinutiTotaleColonnaOrario
                     If MinutiColonna.Visibile Then
                         .IndiceDescrizione = MinutiColonna.IndiceDescrizione
-                        CType(MinutiTotaleColonnaOrario, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = CType(MinutiColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField
+                        .DataField = MinutiColonna.DataField
                         .Split = MinutiColonna.Split
                     Else
                         .Visibile = MinutiColonna.Visibile
                     End If
                 End With
-                lstOreTotaleColumn.Add(MinutiTotaleColonnaOrario)
-
-                ' This column is bound to the Minuti field and follows the same visibility rule as
-                ' the hours column above.
-                Dim CodiceColonna As New MyDataGridNumericColumn
-                With CodiceColonna
-                    If orarioConfigurazione.HasGiorniDefinition = False Then
-                        .IndiceDescrizione = 702
-                        CType(CodiceColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "Minuti_" & IDOrario
-                        .Split = indiceLayer + 1
-                    Else
-                        .Visibile = False
-                    End If
-                End With
-                lstMinutiColumn.Add(CodiceColonna)
-
-                Dim CodiceTotaleColonna As New MyDataGridNumericColumn
-                With CodiceTotaleColonna
-                    If CodiceColonna.Visibile Then
-                        .IndiceDescrizione = CodiceColonna.IndiceDescrizione
-                        CType(CodiceTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = CType(CodiceColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField
-                        .Split = CodiceColonna.Split
-                    Else
-                        .Visibile = CodiceColonna.Visibile
-                    End If
-                End With
-                lstMinutiTotaleColumn.Add(CodiceTotaleColonna)
+                lstMinutiTotaleColumn.Add(MinutiTotaleColonnaOrario)
 
                 indiceLayer += 1
                 ' The new split is inserted at the new indiceLayer in both grids, so split numbers
@@ -360,7 +360,7 @@ Public Class GestioneGiornaliera_Totali
         Dim GiorniTotaleColonna As New MyDataGridNumericColumn
         With GiorniTotaleColonna
             .IndiceDescrizione = 724
-            CType(GiorniTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@GiorniTotale"
+            .DataField = "@GiorniTotale"
             .Split = indiceLayer + 1
         End With
         lstGiorniColumn.Add(GiorniTotaleColonna)
@@ -368,7 +368,7 @@ Public Class GestioneGiornaliera_Totali
         Dim GiorniTotaleTotaleColonna As New MyDataGridNumericColumn
         With GiorniTotaleTotaleColonna
             .IndiceDescrizione = 724
-            CType(GiorniTotaleTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@GiorniTotale"
+            .DataField = "@GiorniTotale"
             .Split = indiceLayer + 1
         End With
         lstGiorniTotaleColumn.Add(GiorniTotaleTotaleColonna)
@@ -376,14 +376,14 @@ Public Class GestioneGiornaliera_Totali
         Dim OreTotaleColonna As New MyDataGridNumericColumn
         With OreTotaleColonna
             .IndiceDescrizione = 701
-            CType(OreTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@OreTotale"
+            .DataField = "@OreTotale"
             .Split = indiceLayer + 1
         End With
         lstOreColumn.Add(OreTotaleColonna)
         Dim OreTotaleTotaleColonna As New MyDataGridNumericColumn
         With OreTotaleTotaleColonna
             .IndiceDescrizione = 701
-            CType(OreTotaleTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@OreTotale"
+            .DataField = "@OreTotale"
             .Split = indiceLayer + 1
         End With
         lstOreTotaleColumn.Add(OreTotaleTotaleColonna)
@@ -391,14 +391,14 @@ Public Class GestioneGiornaliera_Totali
         Dim MinutiTotaleColonna As New MyDataGridNumericColumn
         With MinutiTotaleColonna
             .IndiceDescrizione = 702
-            CType(MinutiTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@MinutiTotale"
+            .DataField = "@MinutiTotale"
             .Split = indiceLayer + 1
         End With
         lstMinutiColumn.Add(MinutiTotaleColonna)
         Dim MinutiTotaleTotaleColonna As New MyDataGridNumericColumn
         With MinutiTotaleTotaleColonna
             .IndiceDescrizione = 702
-            CType(MinutiTotaleTotaleColonna, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "@MinutiTotale"
+            .DataField = "@MinutiTotale"
             .Split = indiceLayer + 1
         End With
         lstMinutiTotaleColumn.Add(MinutiTotaleTotaleColonna)
@@ -546,7 +546,7 @@ Public Class GestioneGiornaliera_Totali
 
         ' A locked text column in split 0 names each row, and its width is scaled to the screen.
         Dim Descrizione_Dipendente_Column As New MyDataGridTextColumn
-        CType(Descrizione_Dipendente_Column, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "Dipendente_Descrizione"
+        Descrizione_Dipendente_Column.DataField = "Dipendente_Descrizione"
         Descrizione_Dipendente_Column.Width = 200 * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
         Descrizione_Dipendente_Column.Locked = True
         With Me.gridTotaliDipendente
@@ -566,23 +566,23 @@ Public Class GestioneGiornaliera_Totali
             For Each Colonna As MyDataGridNumericColumn In lstGiorniColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             For Each Colonna As MyDataGridNumericColumn In lstOreColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             For Each Colonna As MyDataGridNumericColumn In lstMinutiColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
         End With
         Me.Controls.Add(Me.gridTotaliDipendente)
 
         Dim Descrizione_Commessa_Column As New MyDataGridTextColumn
-        CType(Descrizione_Commessa_Column, C1.Win.C1TrueDBGrid.C1DataColumn).DataField = "Commessa_Descrizione"
+        Descrizione_Commessa_Column.DataField = "Commessa_Descrizione"
         Descrizione_Commessa_Column.Width = 200 * Me.ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
         Descrizione_Commessa_Column.Locked = True
         With Me.gridTotaliCommessa
@@ -600,17 +600,17 @@ Public Class GestioneGiornaliera_Totali
             For Each Colonna As MyDataGridNumericColumn In lstGiorniTotaleColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             For Each Colonna As MyDataGridNumericColumn In lstOreTotaleColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
             For Each Colonna As MyDataGridNumericColumn In lstMinutiTotaleColumn
                 .Columns.Add(Colonna)
                 .Splits(Colonna.Split).DisplayColumns(Colonna).FetchStyle = True
-                CType(.Splits(Colonna.Split).HScrollBar, C1.Win.C1TrueDBGrid.Util.SBar).Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
+                .Splits(Colonna.Split).HScrollBar.Style = C1.Win.C1TrueDBGrid.ScrollBarStyleEnum.None
             Next
         End With
         Me.Controls.Add(Me.gridTotaliCommessa)
@@ -646,11 +646,11 @@ Public Class GestioneGiornaliera_Totali
     ''' style.
     ''' </summary>
     Private Sub gridTotaliDipendente_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs)
-        Dim Column As String = Me.gridTotaliDipendente.Columns(e.Col).DataField
-        If Column.ToUpper.StartsWith("ORE") OrElse Column.ToUpper.StartsWith("GIORNI") OrElse Column.ToUpper.StartsWith("MINUTI") Then
+        Dim colField As String = Me.gridTotaliDipendente.Columns(e.Col).DataField
+        If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
             ' The schedule ID is taken from the field suffix in the same way as in DefinizioneGrid
             ' and used to read OrariConfigura_List.
-            Dim orarioConfigura As OrarioConfigurazioneClass = Me.GestioneOrariConfigurazione.OrariConfigura_List(Integer.Parse(Column.Substring(InStrRev(Column, "_"))))
+            Dim orarioConfigura As OrarioConfigurazioneClass = Me.GestioneOrariConfigurazione.OrariConfigura_List(Integer.Parse(colField.Substring(InStrRev(colField, "_"))))
 
             With e.CellStyle
                 ' Empty, DBNull and zero cells are not recoloured. A schedule whose minutes carry
@@ -669,9 +669,9 @@ Public Class GestioneGiornaliera_Totali
     ''' The same colouring rule as the employee grid, read from the job-order grid's own cells.
     ''' </summary>
     Private Sub gridTotaliCommessa_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs)
-        Dim Column As String = Me.gridTotaliCommessa.Columns(e.Col).DataField
-        If Column.ToUpper.StartsWith("ORE") OrElse Column.ToUpper.StartsWith("GIORNI") OrElse Column.ToUpper.StartsWith("MINUTI") Then
-            Dim orarioConfigura As OrarioConfigurazioneClass = Me.GestioneOrariConfigurazione.OrariConfigura_List(Integer.Parse(Column.Substring(InStrRev(Column, "_"))))
+        Dim colField As String = Me.gridTotaliCommessa.Columns(e.Col).DataField
+        If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
+            Dim orarioConfigura As OrarioConfigurazioneClass = Me.GestioneOrariConfigurazione.OrariConfigura_List(Integer.Parse(colField.Substring(InStrRev(colField, "_"))))
 
             With e.CellStyle
                 If Me.gridTotaliCommessa(e.Row, e.Col) IsNot DBNull.Value AndAlso Me.gridTotaliCommessa(e.Row, e.Col).ToString.Length > 0 AndAlso CDbl(Me.gridTotaliCommessa(e.Row, e.Col)) > 0 Then
