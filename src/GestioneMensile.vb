@@ -674,7 +674,7 @@ Partial Public Class GestioneMensile
             Me.gridGiorno(Giorno).Giorno = Me.btnGiorno(Giorno).Giorno
             ' In TrueDBGrid, a holdFields value of True keeps the three columns defined in
             ' DefinizioneGrid instead of generating new ones from the table.
-            CType(gridGiorno(Giorno), BaseGrid.Frame).SetDataBinding(dvGiorno(Giorno), String.Empty, True)
+            gridGiorno(Giorno).SetDataBinding(dvGiorno(Giorno), String.Empty, True)
             gridGiorno(Giorno).Visible = True
         Next
 

@@ -268,25 +268,12 @@ Namespace C1.Win.C1TrueDBGrid
         End Class
     End Namespace
 
-    Namespace BaseGrid
-        ''' <summary>The grid's base control, with its own BindingContext and a single border.</summary>
-        Public MustInherit Class Frame
-            Inherits UserControl
-            Protected Sub New()
-                BindingContext = New BindingContext()
-                BorderStyle = BorderStyle.FixedSingle
-            End Sub
-            ''' <summary>Binds a DataTable or a DataView (dataMember ""); the columns stay.</summary>
-            Public MustOverride Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
-        End Class
-    End Namespace
-
     ''' <summary>
     ''' Changes only mark the grid dirty; its DataGridViews are rebuilt when it is or becomes visible,
     ''' on its next paint, or on Refresh, so that many hidden grids stay cheap to set up.
     ''' </summary>
     Public Class C1TrueDBGrid
-        Inherits BaseGrid.Frame
+        Inherits UserControl
 
         Private ReadOnly _splitList As New List(Of Split)
         Private _source As Object
@@ -309,7 +296,10 @@ Namespace C1.Win.C1TrueDBGrid
         Public Event FetchCellStyle(sender As Object, e As FetchCellStyleEventArgs)
         Public Event BeforeColUpdate(sender As Object, e As BeforeColUpdateEventArgs)
 
+        ''' <summary>With its own BindingContext and a single border.</summary>
         Public Sub New()
+            BindingContext = New BindingContext()
+            BorderStyle = BorderStyle.FixedSingle
             Columns = New C1DataColumnCollection(Me)
             _splitList.Add(New Split(Me))
             Splits = New SplitCollection(_splitList)
@@ -320,7 +310,8 @@ Namespace C1.Win.C1TrueDBGrid
             MarkDirty()
         End Sub
 
-        Public Overrides Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
+        ''' <summary>Binds a DataTable or a DataView (dataMember ""); the columns stay.</summary>
+        Public Sub SetDataBinding(dataSource As Object, dataMember As String, holdFields As Boolean)
             Manager?.EndCurrentEdit()
             If _table IsNot Nothing Then RemoveHandler _table.ColumnChanging, AddressOf TableColumnChanging
             _source = dataSource : _member = If(dataMember, "")
