@@ -331,7 +331,7 @@ Public Class GestioneGiornaliera
     Private Sub Form_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Enter is turned into Tab, so it moves focus to the next control instead of acting as
         ' confirmation.
-        If e.KeyChar = ChrW(13) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             SendKeys.Send(vbTab)
         End If
     End Sub

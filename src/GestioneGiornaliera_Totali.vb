@@ -89,7 +89,7 @@ Public Class GestioneGiornaliera_Totali
         ' only once the layout is final.
         Me.Visible = False
         Me.ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
-        Me.Text = Me.ConfigurazioniSoftware.DescrizioniInLingua(97) & " (" & Me.ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & Me.ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Me.Text = Me.ConfigurazioniSoftware.DescrizioniInLingua(97) & " (" & Me.ConfigurazioniSoftware.DescrizioniInLingua(Me.ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & Me.ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         ' The schedule configuration must receive the settings before its Load, and it must be
         ' loaded before DefinizioneGrid asks it for schedules by ID.
@@ -100,7 +100,7 @@ Public Class GestioneGiornaliera_Totali
         ' depend on the columns and splits created here.
         Me.DefinizioneGrid()
 
-        Me.btnAnnulla.IndiceDescrizione = 9
+        Me.btnAnnulla.IndiceDescrizione = Me.ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
         Me.Controls.Add(Me.btnAnnulla)
 
         Me.ConfiguraOggetti()
@@ -113,7 +113,7 @@ Public Class GestioneGiornaliera_Totali
     ''' the current one.
     ''' </summary>
     Private Sub Form_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        If e.KeyChar = Chr(13) Then
+        If e.KeyChar = Chr(Keys.Enter) Then
             System.Windows.Forms.SendKeys.Send(vbTab)
         End If
     End Sub

@@ -125,8 +125,8 @@ Partial Public Class GestioneMensile
 
         Call ConfigurazioniSoftware.DefinizioneObjStd(Me, "")
 
-        ' The title joins localized description 81 with description 1 and the application version.
-        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(81) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        ' The title joins localized description 81 with the version caption and the application version.
+        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(81) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         GestioneDipendenti.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
         GestioneOre.ConfigurazioniSoftware = Me.ConfigurazioniSoftware
@@ -324,7 +324,7 @@ Partial Public Class GestioneMensile
             panelVisualizzazione.Controls.Add(btnVisualizza)
         End With
 
-        btnAnnulla.IndiceDescrizione = 9
+        btnAnnulla.IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
         Me.Controls.Add(btnAnnulla)
 
         Me.ConfiguraOggetti()

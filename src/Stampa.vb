@@ -99,7 +99,7 @@ Public Class Stampa
         ConfigurazioniSoftware.DefinizioneObjStd(Me)
 
         'Indicazione del form in barra del titolo
-        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(721) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(1) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
+        Me.Text = ConfigurazioniSoftware.DescrizioniInLingua(721) & " (" & ConfigurazioniSoftware.DescrizioniInLingua(ConfigurazioniSoftware.Constants.StandardDescriptions.Versione) & " " & ConfigurazioniSoftware.Constants.Application.Versione & ")"
 
         'Definizione di tutte le caratteristiche degli oggetti presenti nel FORM
 
@@ -178,13 +178,13 @@ Public Class Stampa
 
         'Buttons
         With btnOK
-            .IndiceDescrizione = 17
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.OK
             .PosizioneRiga = panelTipoStampa.PosizioneRiga + 1
         End With
         Me.Controls.Add(btnOK)
 
         With btnAnnulla
-            .IndiceDescrizione = 9
+            .IndiceDescrizione = ConfigurazioniSoftware.Constants.StandardDescriptions.Annulla
             .PosizioneRiga = btnOK.PosizioneRiga
         End With
         Me.Controls.Add(btnAnnulla)
