@@ -927,7 +927,7 @@ Public Class GestioneGiornaliera
         '-----------------------------------------------
         For Each strDipCom As String In listDip
             Dim IntDipendente As Integer = Integer.Parse(strDipCom.Split("#"c)(0))  'Dipendente
-            Dim ListaOreStd As New List(Of Configurazioni.OrarioStandardClass)     'Lista delle ore standard 
+            Dim ListaOreStd As List(Of Configurazioni.OrarioStandardClass)     'Lista delle ore standard 
             Dim IntCommessa As Integer
 
             If optVisualizzazioneEstesa.Checked Then
@@ -1326,11 +1326,9 @@ Public Class GestioneGiornaliera
                 End If
             End If
 
-            Dim Dsw As DataView
             ' A DataView over dtGestione. Edits made through it land in the table that btnOK_Click
             ' reads, and rows filtered out keep their values and are saved too.
-            Dsw = New DataView(dtGestione, xVisibleCommessa.ToString, String.Empty, DataViewRowState.CurrentRows)
-            gridGestione.SetDataBinding(Dsw, "", True)
+            gridGestione.SetDataBinding(New DataView(dtGestione, xVisibleCommessa.ToString, String.Empty, DataViewRowState.CurrentRows), "", True)
 
             Dim SplitAzzerati As New List(Of Integer)
             For Each objStd As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
@@ -1378,14 +1376,12 @@ Public Class GestioneGiornaliera
             Dim OreConfiguraCodice As String = colField.Substring(InStrRev(colField, "_"))
             Dim OrarioConfig As Configurazioni.OrarioConfigurazioneClass = GestioneOrariConfigurazione.OrariConfigura_List(Integer.Parse(OreConfiguraCodice))
 
-            Dim cellStyle As C1.Win.C1TrueDBGrid.Style = e.CellStyle
             If gridGestione(e.Row, e.Col) IsNot DBNull.Value AndAlso gridGestione(e.Row, e.Col).ToString.Length <> 0 AndAlso CDbl(gridGestione(e.Row, e.Col)) <> 0 Then
                 ' ColoreTesto and ColoreSfondo are stored as integer strings and passed to
                 ' Color.FromArgb(Int32), which reads them as packed ARGB values.
-                cellStyle.ForeColor = Color.FromArgb(Integer.Parse(OrarioConfig.ColoreTesto))
-                cellStyle.BackColor = Color.FromArgb(Integer.Parse(OrarioConfig.ColoreSfondo))
+                e.CellStyle.ForeColor = Color.FromArgb(Integer.Parse(OrarioConfig.ColoreTesto))
+                e.CellStyle.BackColor = Color.FromArgb(Integer.Parse(OrarioConfig.ColoreSfondo))
             End If
-            cellStyle = Nothing
         End If
     End Sub
     ''' <summary>
@@ -1588,8 +1584,7 @@ Public Class GestioneGiornaliera
         Dim dtDa As Date = New Date(Anno, Mese, Giorno)
         Dim dtA As Date = New Date(Anno, Mese, Giorno)
         For Each DipendenteCodice As Integer In DipendentiValidi
-            Dim listOrariResidui As List(Of Configurazioni.OrarioResiduoClass) = New List(Of Configurazioni.OrarioResiduoClass)
-            listOrariResidui = GestioneDipendenti.LoadOrariResidui(DipendenteCodice)
+            Dim listOrariResidui As List(Of Configurazioni.OrarioResiduoClass) = GestioneDipendenti.LoadOrariResidui(DipendenteCodice)
             For Each orResiduo As Configurazioni.OrarioResiduoClass In listOrariResidui
                 Dim oraConfigu As Configurazioni.OrarioConfigurazioneClass = GestioneOrariConfigurazione.GetOrarioConfigura_ByID(orResiduo.OrarioCodice)
                 ' An allowance counts only when its hour type has residuals, its amount is

@@ -81,10 +81,8 @@ Public Class MyGrid_GestioneGiornaliera
     ''' </summary>
     Private Sub MyGrid_GestioneGiornaliera_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs) Handles MyBase.FetchCellStyle
         Dim NomeCampo As String
-        Dim CellStyle As C1.Win.C1TrueDBGrid.Style
 
         NomeCampo = Me.Columns(e.Col).DataField
-        CellStyle = e.CellStyle
         ' A column counts as an hours column when its DataField starts with "ORE" in any case,
         ' so every bound column needs a DataField of at least three characters for
         ' Substring(0, 3).
@@ -93,14 +91,14 @@ Public Class MyGrid_GestioneGiornaliera
             ' above zero in the cell itself; a positive value alone gives LightCyan; anything
             ' else gives White.
             If (Not Me(e.Row, e.Col - 1) Is DBNull.Value) AndAlso (Me(e.Row, e.Col - 1).ToString.Length <> 0) AndAlso (Not Me(e.Row, e.Col) Is DBNull.Value) AndAlso (Me(e.Row, e.Col).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col)) > 0 Then
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.LawnGreen
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.LawnGreen
             ElseIf (Not Me(e.Row, e.Col) Is DBNull.Value) AndAlso (Me(e.Row, e.Col).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col)) > 0 Then
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.LightCyan
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.LightCyan
             Else
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.White
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.White
             End If
         Else
             ' Any other column looks at the next two columns: if the one right after holds,
@@ -108,20 +106,16 @@ Public Class MyGrid_GestioneGiornaliera
             ' holds 4, it turns LightCyan. The layout must therefore give such a column two
             ' columns after it.
             If (Not Me(e.Row, e.Col + 1) Is DBNull.Value) AndAlso (Me(e.Row, e.Col + 1).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col + 1)) > 0 Then
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.LawnGreen
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.LawnGreen
             ElseIf (Not Me(e.Row, e.Col + 2) Is DBNull.Value) AndAlso (Me(e.Row, e.Col + 2).ToString.Length <> 0) AndAlso CInt(Me(e.Row, e.Col + 2)) > 0 Then
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.LightCyan
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.LightCyan
             Else
-                CellStyle.ForeColor = Color.Black
-                CellStyle.BackColor = Color.White
+                e.CellStyle.ForeColor = Color.Black
+                e.CellStyle.BackColor = Color.White
             End If
         End If
-
-        ' Clearing the local variable does not undo anything, because the style was changed
-        ' through the object taken from e.CellStyle.
-        CellStyle = Nothing
     End Sub
 
 #Region " Proprietà "

@@ -288,13 +288,8 @@ Public Class Stampa
     ''' other tag does nothing.
     ''' </summary>
     Private Sub tlbStandard_ButtonClick(ByVal sender As Object, ByVal e As ToolBarButtonClickEventArgs) Handles tlbStandard.ButtonClick
-        Dim Tag As String
-
-        'Inserimento del codice associato al pulsante
-        Tag = e.Button.Tag.ToString
-
         'Richiama la routine opportuna per ciascuno dei pulsanti
-        Select Case Tag
+        Select Case e.Button.Tag.ToString
             Case "HELP"
                 If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
                     ConfigurazioniSoftware.Help_Avvia("Stampe Mensili")
