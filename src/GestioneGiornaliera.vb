@@ -457,14 +457,14 @@ Public Class GestioneGiornaliera
     ''' </summary>
     Private Sub DefinizioneGrid()
         Dim dataOre As Date = New Date(Anno, Mese, Giorno)
-        Dim dtOrari As List(Of Configurazioni.OrarioConfigurazioneClass) = GestioneOrariConfigurazione.Load("", False, False, False, False)
-        Dim dtCommesse As List(Of Configurazioni.CommessaClass) = GestioneCommesse.Load(String.Empty, True, False, dataOre, False)
+        Dim listOrari As List(Of Configurazioni.OrarioConfigurazioneClass) = GestioneOrariConfigurazione.Load("", False, False, False, False)
+        Dim listCommesse As List(Of Configurazioni.CommessaClass) = GestioneCommesse.Load(String.Empty, True, False, dataOre, False)
         Dim hasGestioneSede As Boolean = ConfigurazioniSoftware.CurrentOptions.HasGestioneSede
 
         ' With no jobs for the date, a placeholder with code 0 is used, so the views still have
         ' one job to build from. In compact view, code 0 accepts every hour type.
-        If dtCommesse.Count = 0 Then
-            dtCommesse.Add(New Configurazioni.CommessaClass() With {.Codice = 0})
+        If listCommesse.Count = 0 Then
+            listCommesse.Add(New Configurazioni.CommessaClass() With {.Codice = 0})
         End If
 
         'Campi griglia standard
@@ -499,7 +499,7 @@ Public Class GestioneGiornaliera
         ' Each active job becomes a tree node that starts selected ("ON") and is tagged with its
         ' code. The tag is later matched against the job part of compact column names and against
         ' Commessa_Codice in the extended row filter.
-        For Each Commessa As Configurazioni.CommessaClass In dtCommesse
+        For Each Commessa As Configurazioni.CommessaClass In listCommesse
             'Aggiungo le commesse valide nell'intervallo di date selezionato
             '-------------------------------------------------------------------------------------------
             If Commessa.IsAttiva(dataOre) Then
@@ -541,7 +541,7 @@ Public Class GestioneGiornaliera
                 Else
                     'Visualizzazione COMPATTA
                     '--------------------------------------------------------
-                    For Each OrarioStd As Configurazioni.OrarioConfigurazioneClass In dtOrari
+                    For Each oraConfigurazione As Configurazioni.OrarioConfigurazioneClass In listOrari
                         Dim OrarioValido As Boolean = False
 
                         ' Compact view: the code-0 job accepts every hour type. Any other job
@@ -552,7 +552,7 @@ Public Class GestioneGiornaliera
                         Else
                             If Commessa.OrariValidi IsNot Nothing Then
                                 For Each i As Integer In Commessa.OrariValidi
-                                    If i = OrarioStd.Codice Then
+                                    If i = oraConfigurazione.Codice Then
                                         OrarioValido = True
                                         Exit For
                                     End If
@@ -563,7 +563,7 @@ Public Class GestioneGiornaliera
                         If OrarioValido Then
 
                             'Aggiungo le colonne ore e minuti
-                            Dim ColumnOreName As String = Commessa.Codice.ToString.TrimEnd() & "_" & OrarioStd.Codice.ToString.TrimEnd()
+                            Dim ColumnOreName As String = Commessa.Codice.ToString.TrimEnd() & "_" & oraConfigurazione.Codice.ToString.TrimEnd()
 
                             With dtGestione.Columns
                                 .Add("Giorni_" & ColumnOreName, GetType(Double))
@@ -580,7 +580,7 @@ Public Class GestioneGiornaliera
                                 ' compact view only the used columns enter the lists, so the
                                 ' unused ones never reach the grid, although their table columns
                                 ' exist.
-                                If OrarioStd.HasGiorniDefinition Then
+                                If oraConfigurazione.HasGiorniDefinition Then
                                     .IndiceDescrizione = 724
                                     .DataField = "Giorni_" & ColumnOreName
                                     .Definisci_Limiti(9999, -9999, 2)
@@ -596,7 +596,7 @@ Public Class GestioneGiornaliera
                             '-------------------------------------------------------
                             Dim grdColOre As New Configurazioni.MyDataGridNumericColumn
                             With grdColOre
-                                If Not OrarioStd.HasGiorniDefinition Then
+                                If Not oraConfigurazione.HasGiorniDefinition Then
                                     .IndiceDescrizione = 701
                                     .DataField = "Ore_" & ColumnOreName
                                     .Definisci_Limiti(99999, -99999, 0)
@@ -612,7 +612,7 @@ Public Class GestioneGiornaliera
                             '-------------------------------------------------------
                             Dim grdColMinuti As New Configurazioni.MyDataGridNumericColumn
                             With grdColMinuti
-                                If Not OrarioStd.HasGiorniDefinition Then
+                                If Not oraConfigurazione.HasGiorniDefinition Then
                                     .IndiceDescrizione = 702
                                     .DataField = "Minuti_" & ColumnOreName
                                     .Definisci_Limiti(59, 0, 0)
@@ -634,10 +634,10 @@ Public Class GestioneGiornaliera
                             gridGestione.Splits(NumeroSplit).CaptionStyle.HorizontalAlignment = C1.Win.C1TrueDBGrid.AlignHorzEnum.Center
                             ' The job name is added to the caption only when more than one job
                             ' exists; with a single job the caption shows just the hour type.
-                            If dtCommesse.Count > 1 Then
-                                gridGestione.Splits(NumeroSplit).Caption = Commessa.Descrizione & Environment.NewLine & OrarioStd.Descrizione
+                            If listCommesse.Count > 1 Then
+                                gridGestione.Splits(NumeroSplit).Caption = Commessa.Descrizione & Environment.NewLine & oraConfigurazione.Descrizione
                             Else
-                                gridGestione.Splits(NumeroSplit).Caption = OrarioStd.Descrizione
+                                gridGestione.Splits(NumeroSplit).Caption = oraConfigurazione.Descrizione
                             End If
                         End If
                     Next
@@ -651,7 +651,7 @@ Public Class GestioneGiornaliera
         ' columns also enter the lists, as invisible grid columns.
         If optVisualizzazioneEstesa.Checked Then
             Dim oraConfigurazione As Configurazioni.OrarioConfigurazioneClass
-            For Each oraConfigurazione In dtOrari
+            For Each oraConfigurazione In listOrari
                 Dim oraConfigurazioneCodice As String = oraConfigurazione.Codice.ToString.TrimEnd()
                 'Aggiungo le colonne ore e minuti
                 dtGestione.Columns.Add("Giorni_" & oraConfigurazioneCodice, GetType(System.Double))
@@ -736,7 +736,7 @@ Public Class GestioneGiornaliera
 
         ' Job filtering (combo, tree and select/deselect buttons) appears only when more than one
         ' job exists. With a single job all of it stays hidden.
-        If dtCommesse.Count > 1 Then
+        If listCommesse.Count > 1 Then
             lblCommessaSingolaSelect.Visible = True
             cmbCommessaSingolaSelect.Visible = True
             With panelCommesseSeleziona
@@ -835,7 +835,7 @@ Public Class GestioneGiornaliera
                 Else
                     'Visualizzazione estesa
                     '--------------------------
-                    For Each Commessa As Configurazioni.CommessaClass In dtCommesse
+                    For Each Commessa As Configurazioni.CommessaClass In listCommesse
                         'Se non è già definita
                         If Not (OreDefinite.Contains(dipendente.Codice.ToString & "#" & Commessa.Codice.ToString)) Then
                             listDip.Add(dipendente.Codice.ToString & "#" & Commessa.Codice.ToString)
@@ -1025,7 +1025,7 @@ Public Class GestioneGiornaliera
                 .DataField = "Commessa_Descrizione"
                 .Locked = True
                 .Width = My.Computer.Screen.Bounds.Width * 0.1
-                If dtCommesse.Count = 1 Then
+                If listCommesse.Count = 1 Then
                     .Visibile = False
                 End If
             End With

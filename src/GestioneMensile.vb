@@ -199,17 +199,17 @@ Partial Public Class GestioneMensile
             .PosizioneColonna = lblAnno.PosizioneColonna + 1
             .Definisci_MaxLenght(4)
             .Width = CInt(50 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
-            Dim SelectedValue As Integer = -1
+            Dim IndiceAnnoCorrente As Integer = -1
             ' Builds the year list and selects the current year. Example with current year Y: if
             ' the defined years are Y-2 and Y+1, the items become Y-2, Y, Y+1 and Y is selected.
             ' The current year goes just before the first defined year greater than it.
             For Each A As Integer In ConfigurazioniSoftware.GetAnniDefiniti
                 If A = Now.Date.Year Then
                     .Items.Add(A)
-                    SelectedValue = .Items.Count - 1
-                ElseIf A > Now.Date.Year AndAlso SelectedValue = -1 Then
+                    IndiceAnnoCorrente = .Items.Count - 1
+                ElseIf A > Now.Date.Year AndAlso IndiceAnnoCorrente = -1 Then
                     .Items.Add(Now.Date.Year.ToString)
-                    SelectedValue = .Items.Count - 1
+                    IndiceAnnoCorrente = .Items.Count - 1
                     .Items.Add(A.ToString)
                 Else
                     .Items.Add(A.ToString)
@@ -217,8 +217,8 @@ Partial Public Class GestioneMensile
             Next
             ' No defined year was equal to or later than the current one, including the case of an
             ' empty list. The current year is appended at the end and selected.
-            If SelectedValue >= 0 Then
-                .SelectedIndex = SelectedValue
+            If IndiceAnnoCorrente >= 0 Then
+                .SelectedIndex = IndiceAnnoCorrente
             Else
                 .Items.Add(Now.Date.Year.ToString)
                 .SelectedIndex = .Items.Count - 1
