@@ -385,8 +385,8 @@ Public Class GestioneGiornaliera
 
         ' Split captions are made three times taller, so two-line captions (job description over
         ' hour-type description) fit.
-        For Each objStd As C1.Win.C1TrueDBGrid.Split In gridGestione.Splits
-            objStd.CaptionHeight *= 3
+        For Each objSplit As C1.Win.C1TrueDBGrid.Split In gridGestione.Splits
+            objSplit.CaptionHeight *= 3
         Next
         '--------------------------------------------------------------------------
 
@@ -1117,8 +1117,8 @@ Public Class GestioneGiornaliera
         ElseIf NumeroSplit > 5 Then
             StdColWidth = 40
         End If
-        For Each objStd As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
-            If TypeOf objStd Is Configurazioni.MyDataGridNumericColumn Then CType(objStd, Configurazioni.MyDataGridNumericColumn).Width = StdColWidth
+        For Each objColonna As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
+            If TypeOf objColonna Is Configurazioni.MyDataGridNumericColumn Then CType(objColonna, Configurazioni.MyDataGridNumericColumn).Width = StdColWidth
         Next
 
         gridGestione.Splits(0).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
@@ -1245,13 +1245,13 @@ Public Class GestioneGiornaliera
             ' Visible width of each split reached so far. The columns come kind by kind (days, hours,
             ' minutes), so those of one split are not consecutive.
             Dim LarghezzaSplit As New Dictionary(Of Integer, Integer)
-            For Each objStd As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
-                Dim colField As String = objStd.DataField
+            For Each objColonna As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
+                Dim colField As String = objColonna.DataField
                 ' Only Giorni_, Ore_ and Minuti_ columns are shown or hidden per selection. "@"
                 ' totals columns only get the standard width.
                 If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
                     ' A split's width starts at 0 when the walk reaches its first column.
-                    If Not LarghezzaSplit.ContainsKey(objStd.Split) Then LarghezzaSplit.Add(objStd.Split, 0)
+                    If Not LarghezzaSplit.ContainsKey(objColonna.Split) Then LarghezzaSplit.Add(objColonna.Split, 0)
 
                     Dim ColumnCommessaName() As String = colField.Split("_"c)
                     ' In compact names the second part is the job code, for example "5" in
@@ -1261,7 +1261,7 @@ Public Class GestioneGiornaliera
                     If Not ListaCommesse.Contains(strCommessaCodice) Then
                         'Gestione non visibile
                         'In quanto non selezionata
-                        gridGestione.Splits(objStd.Split).SplitSize = 0
+                        gridGestione.Splits(objColonna.Split).SplitSize = 0
                     Else
                         'Se è selezionato un orario singolo filtro col codice dell'orario presente nel nome della colonna;
                         'se il valore selezionato vale -1 non c'è un orario selezionato e quindi non filtro
@@ -1270,22 +1270,22 @@ Public Class GestioneGiornaliera
                             ' The third name part is the hour-type code, for example "2" in
                             ' Ore_5_2. A column of another hour type gets zero width, and its
                             ' split zero size.
-                            gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = 0
+                            gridGestione.Splits(objColonna.Split).DisplayColumns(objColonna).Width = 0
 
-                            gridGestione.Splits(objStd.Split).SplitSize = 0
+                            gridGestione.Splits(objColonna.Split).SplitSize = 0
                         Else
-                            gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = StdColWidth
+                            gridGestione.Splits(objColonna.Split).DisplayColumns(objColonna).Width = StdColWidth
                             'Aumento la grandezza dello split cui appartiene la colonna
-                            LarghezzaSplit(objStd.Split) += StdColWidth
+                            LarghezzaSplit(objColonna.Split) += StdColWidth
                             ' Each visible column widens its split by one column width.
-                            gridGestione.Splits(objStd.Split).SplitSize = LarghezzaSplit(objStd.Split)
+                            gridGestione.Splits(objColonna.Split).SplitSize = LarghezzaSplit(objColonna.Split)
                         End If
 
-                        gridGestione.Splits(objStd.Split).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
+                        gridGestione.Splits(objColonna.Split).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
                     End If
                 ElseIf colField.ToUpper.StartsWith("@") Then
-                    gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = StdColWidth
-                    gridGestione.Splits(objStd.Split).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
+                    gridGestione.Splits(objColonna.Split).DisplayColumns(objColonna).Width = StdColWidth
+                    gridGestione.Splits(objColonna.Split).SplitSizeMode = C1.Win.C1TrueDBGrid.SizeModeEnum.NumberOfColumns
                 End If
             Next
             ' Rebinds to the whole table, because compact view filters columns only and never
@@ -1331,15 +1331,15 @@ Public Class GestioneGiornaliera
             gridGestione.SetDataBinding(New DataView(dtGestione, xVisibleCommessa.ToString, String.Empty, DataViewRowState.CurrentRows), "", True)
 
             Dim SplitAzzerati As New List(Of Integer)
-            For Each objStd As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
-                Dim colField As String = objStd.DataField
+            For Each objColonna As Configurazioni.MyDataGridTextColumn In gridGestione.Columns
+                Dim colField As String = objColonna.DataField
                 If colField.ToUpper.StartsWith("ORE") OrElse colField.ToUpper.StartsWith("GIORNI") OrElse colField.ToUpper.StartsWith("MINUTI") Then
                     ' Every hour split starts at zero size at its first column (the columns come
                     ' kind by kind, so those of one split are not consecutive) and grows by one
                     ' width per visible column below.
-                    If Not SplitAzzerati.Contains(objStd.Split) Then
-                        SplitAzzerati.Add(objStd.Split)
-                        gridGestione.Splits(objStd.Split).SplitSize = 0
+                    If Not SplitAzzerati.Contains(objColonna.Split) Then
+                        SplitAzzerati.Add(objColonna.Split)
+                        gridGestione.Splits(objColonna.Split).SplitSize = 0
                     End If
 
                     'Se è selezionato un orario singolo filtro col codice dell'orario presente nel nome della colonna;
@@ -1348,12 +1348,12 @@ Public Class GestioneGiornaliera
 
                         ' Extended names have the hour-type code as second part, for example "2"
                         ' in Ore_2. Columns of other hour types get zero width.
-                        gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = 0
+                        gridGestione.Splits(objColonna.Split).DisplayColumns(objColonna).Width = 0
                     Else
-                        gridGestione.Splits(objStd.Split).DisplayColumns(objStd).Width = StdColWidth
+                        gridGestione.Splits(objColonna.Split).DisplayColumns(objColonna).Width = StdColWidth
 
                         'Aumento la grandezza dello split cui appartiene la colonna
-                        gridGestione.Splits(objStd.Split).SplitSize += StdColWidth
+                        gridGestione.Splits(objColonna.Split).SplitSize += StdColWidth
                     End If
 
                 End If
@@ -1398,24 +1398,24 @@ Public Class GestioneGiornaliera
 
         'Calcolo il totale orizzontale
         '-------------------------------
-        For Each objStd As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
-            If Not objStd.Value Is DBNull.Value Then
-                If objStd.DataField.ToLower.StartsWith("ore") Then
-                    TotOre += CInt(objStd.Value)
-                ElseIf objStd.DataField.ToLower.StartsWith("minuti") Then
-                    TotMinuti += CInt(objStd.Value)
+        For Each objColonna As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
+            If Not objColonna.Value Is DBNull.Value Then
+                If objColonna.DataField.ToLower.StartsWith("ore") Then
+                    TotOre += CInt(objColonna.Value)
+                ElseIf objColonna.DataField.ToLower.StartsWith("minuti") Then
+                    TotMinuti += CInt(objColonna.Value)
                 End If
             End If
         Next
         'Aggiorno le colonne dei totali
         '-------------------------------
-        For Each objStd As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
+        For Each objColonna As C1.Win.C1TrueDBGrid.C1DataColumn In gridGestione.Columns
             ' Minutes fold into hours. Hours 7 and 1 with minutes 45 and 30 give TotOre 8 and
             ' TotMinuti 75, so the totals become 9 and 15.
-            If objStd.DataField.ToLower.StartsWith("@ore") Then
-                objStd.Value = Decimal.Add(TotOre, Decimal.Truncate(TotMinuti / 60))
-            ElseIf objStd.DataField.ToLower.StartsWith("@minuti") Then
-                objStd.Value = CDec(TotMinuti) - (Decimal.Truncate(TotMinuti / 60) * 60)
+            If objColonna.DataField.ToLower.StartsWith("@ore") Then
+                objColonna.Value = Decimal.Add(TotOre, Decimal.Truncate(TotMinuti / 60))
+            ElseIf objColonna.DataField.ToLower.StartsWith("@minuti") Then
+                objColonna.Value = CDec(TotMinuti) - (Decimal.Truncate(TotMinuti / 60) * 60)
             End If
         Next
     End Sub
@@ -1485,8 +1485,8 @@ Public Class GestioneGiornaliera
 
             ' The five fixed columns come first in dtGestione.Columns, so the employee, job and
             ' note of the row are known before any hour column is read.
-            For Each objStd As DataColumn In dtGestione.Columns
-                Dim colField As String = objStd.ColumnName.ToLower
+            For Each objColonna As DataColumn In dtGestione.Columns
+                Dim colField As String = objColonna.ColumnName.ToLower
                 Select Case colField
                     Case "dipendente_codice"
                         Dipendente_Codice = CInt(dRow("Dipendente_Codice"))
@@ -1510,41 +1510,41 @@ Public Class GestioneGiornaliera
                         If optVisualizzazioneCompatta.Checked Then
                             ' In compact view rows carry no job; it is taken from the column name,
                             ' so job 5 comes from Ore_5_2.
-                            Commessa_Codice = Integer.Parse(objStd.ColumnName.Split("_"c)(1))
+                            Commessa_Codice = Integer.Parse(objColonna.ColumnName.Split("_"c)(1))
                         End If
                         ' Minute columns are skipped here because each is read together with its
                         ' Ore_ column.
-                        If Not objStd.ColumnName.StartsWith("Minuti") Then
+                        If Not objColonna.ColumnName.StartsWith("Minuti") Then
 
                             ' The hour-type code is the text after the last "_", the same as in
                             ' FetchCellStyle, so Ore_5_2 gives code 2 and Ore_2 gives code 2.
                             Dim t As New Configurazioni.OraClass() With {.Dipendente = Dipendente_Codice, .Commessa = Commessa_Codice, _
                                                             .Giorno = Giorno, .Note = NoteDipendente, _
-                                                            .CodiceOrario = Integer.Parse(objStd.ColumnName.Substring(InStrRev(objStd.ColumnName, "_", -1)))}
-                            If objStd.ColumnName.StartsWith("Giorni") Then
+                                                            .CodiceOrario = Integer.Parse(objColonna.ColumnName.Substring(InStrRev(objColonna.ColumnName, "_", -1)))}
+                            If objColonna.ColumnName.StartsWith("Giorni") Then
                                 'GIORNI
                                 '----------
-                                If dRow(objStd.ColumnName) IsNot DBNull.Value Then
-                                    t.Giorni = CDbl(dRow(objStd.ColumnName))
+                                If dRow(objColonna.ColumnName) IsNot DBNull.Value Then
+                                    t.Giorni = CDbl(dRow(objColonna.ColumnName))
                                     ' A day entry is kept when it is not zero (a negative one is a
                                     ' correction) or the row has a note.
                                     If t.Giorni <> 0 OrElse t.Note.Length > 0 Then
                                         TotaleOre.Add(t)
                                     End If
                                 End If
-                            ElseIf objStd.ColumnName.StartsWith("Ore") Then
+                            ElseIf objColonna.ColumnName.StartsWith("Ore") Then
                                 'ORE
                                 '--------
-                                If dRow(objStd.ColumnName) IsNot DBNull.Value Then
-                                    t.Ore = CInt(dRow(objStd.ColumnName))
+                                If dRow(objColonna.ColumnName) IsNot DBNull.Value Then
+                                    t.Ore = CInt(dRow(objColonna.ColumnName))
                                 End If
 
                                 'MINUTI
                                 '------------
-                                If dRow(objStd.ColumnName.Replace("Ore", "Minuti")) IsNot DBNull.Value Then
+                                If dRow(objColonna.ColumnName.Replace("Ore", "Minuti")) IsNot DBNull.Value Then
                                     ' The matching minute column is found by replacing "Ore" with
                                     ' "Minuti", so Ore_5_2 pairs with Minuti_5_2.
-                                    t.Minuti = CInt(dRow(objStd.ColumnName.Replace("Ore", "Minuti")))
+                                    t.Minuti = CInt(dRow(objColonna.ColumnName.Replace("Ore", "Minuti")))
                                 End If
 
                                 ' An entry is kept when hours (negative for a correction) or
