@@ -848,7 +848,7 @@ Public Class GestioneGiornaliera
         'Carico le ore effettivamente inserite
         '---------------------------------------------------------------------
         Dim TotaleOre As List(Of Configurazioni.OraClass) = GestioneOre.Load(New Date(Anno, Mese, Giorno), New Date(Anno, Mese, Giorno), False, 0, 0)
-        Dim DswView As New DataView(dtGestione, String.Empty, String.Empty, DataViewRowState.CurrentRows)
+        Dim dvGestione As New DataView(dtGestione, String.Empty, String.Empty, DataViewRowState.CurrentRows)
 
         For Each Ora As Configurazioni.OraClass In TotaleOre
             ' Any saved entry removes its key from listDip, so an employee (or employee and job)
@@ -865,19 +865,19 @@ Public Class GestioneGiornaliera
 
             'Ricerco la riga di appartenenza
             '-------------------------------------
-            DswView.RowFilter = "Dipendente_Codice = " & (Ora.Dipendente)
+            dvGestione.RowFilter = "Dipendente_Codice = " & (Ora.Dipendente)
 
             ' Compact view finds the row by employee alone; extended view also matches the job,
             ' since one employee has a row per job.
             If optVisualizzazioneEstesa.Checked Then
                 'Visualizzazione estesa
                 '--------------------------
-                DswView.RowFilter += " AND Commessa_Codice = " & Ora.Commessa
+                dvGestione.RowFilter += " AND Commessa_Codice = " & Ora.Commessa
             End If
 
             ' An entry with no matching row, for example one for an employee not active on the
             ' day, is skipped and not shown.
-            If DswView.Count > 0 Then
+            If dvGestione.Count > 0 Then
                 Dim ColumnOreName As String
                 If optVisualizzazioneCompatta.Checked Then
                     ColumnOreName = Ora.Commessa.ToString.TrimEnd() & "_" & Ora.CodiceOrario.ToString.TrimEnd()
@@ -887,7 +887,7 @@ Public Class GestioneGiornaliera
 
                 'Inserisco le ore
                 '--------------------------------------------------
-                Dim dRow As DataRow = DswView(0).Row
+                Dim dRow As DataRow = dvGestione(0).Row
 
                 ' If the saved entry's job or hour type has no column (for example a job no longer
                 ' offered), the triple is added to the table on the fly. The value then has no
@@ -943,16 +943,16 @@ Public Class GestioneGiornaliera
                 If GiornoSettimana = oraStd.Giorno Then
                     'Se è in questo giorno della settimana
                     '-----------------------------------------------
-                    Dim DswViewOreStd As New DataView(dtGestione, String.Empty, String.Empty, DataViewRowState.CurrentRows)
+                    Dim dvOreStd As New DataView(dtGestione, String.Empty, String.Empty, DataViewRowState.CurrentRows)
 
                     ' Patch aggiunta per gestire anche la commessa nulla 
                     '-------------------------------------------------------
-                    DswViewOreStd.RowFilter = "Dipendente_Codice = " & (IntDipendente)
+                    dvOreStd.RowFilter = "Dipendente_Codice = " & (IntDipendente)
                     If optVisualizzazioneEstesa.Checked Then
-                        DswViewOreStd.RowFilter += " AND Commessa_Codice = " & IntCommessa
+                        dvOreStd.RowFilter += " AND Commessa_Codice = " & IntCommessa
                     End If
 
-                    If DswViewOreStd.Count > 0 Then
+                    If dvOreStd.Count > 0 Then
                         Dim strColumnOreName As String
                         If optVisualizzazioneCompatta.Checked Then
                             strColumnOreName = oraStd.CommessaCodice.ToString.TrimEnd() & "_" & oraStd.CodiceOrario.ToString.TrimEnd()
@@ -965,7 +965,7 @@ Public Class GestioneGiornaliera
                         ' A job or hour type with no column on this sheet (a job no longer active,
                         ' an hour type not valid for the job) gets no standard hours.
                         If Not dtGestione.Columns.Contains("Ore_" & strColumnOreName) Then Continue For
-                        Dim dRow As DataRow = DswViewOreStd(0).Row
+                        Dim dRow As DataRow = dvOreStd(0).Row
                         ' Standard hours overwrite the cell and add to the row totals. Day-based
                         ' values are not prefilled.
                         If oraStd.Ore <> 0 Then
